@@ -1,0 +1,69 @@
+Option Compare Text
+Imports Foxtable
+Imports Foxtable.Design
+
+Partial Public Module UserCode
+    Sub A11mdfqAjwi9hGEOb(ByVal e As Foxtable.FormEventArgs)
+        Dim tree As Foxtable.WinForm.TreeView
+        tree = CType(OO_00oOO.Forms("基础设置").Controls("fwTree"), Foxtable.WinForm.TreeView)
+        Dim lv As Foxtable.WinForm.ListView
+        lv = CType(OO_00oOO.Forms("基础设置").Controls("fwLvw"), Foxtable.WinForm.ListView)
+        Dim louCB As Foxtable.WinForm.TextBox, fangCB As Foxtable.WinForm.TextBox
+        louCB = CType(e.Form.Controls("lfName"), Foxtable.WinForm.TextBox)
+        fangCB = CType(e.Form.Controls("lcName"), Foxtable.WinForm.TextBox)
+        Dim btn_sx As Foxtable.WinForm.Button
+        btn_sx = CType(OO_00oOO.Forms("基础设置").Controls("btn_sx"), Foxtable.WinForm.Button)
+        Dim table As Foxtable.Table
+        table = OO_00oOO.Tables("fangwuTable")
+        ' The button text on 基础设置 decides whether this form adds or edits a room.
+        If btn_sx.Text = "新增房间" Then
+            e.Form.Text = "新增房间"
+            ' Adding needs a selected floor node under a building node. The floor Name becomes
+            ' fuID and the building Name becomes louID.
+            louCB.Value = tree.SelectedNode.ParentNode.Text
+            fangCB.Value = tree.SelectedNode.Text
+            Dim row As Foxtable.Row
+            row = table.AddNew()
+            If row Is Nothing Then Exit Sub
+            ' The count already includes the new row, so with 5 rows the new ID is 6.
+            row("ID") = OO_00oOO.DataTables("fangwuTable").DataRows.Count
+            row("fuID") = tree.SelectedNode.Name
+            row("louID") = tree.SelectedNode.ParentNode.Name
+            row("levelType") = "房间"
+            Dim n As Integer, dt As Foxtable.DataTable, dr As Foxtable.DataRow
+            n = 10 '费用行数
+            dt = OO_00oOO.DataTables("CostSetting")
+            ' Each new room gets ten blank fee rows, with senID and sortID running 1 to 10. Each
+            ' ID is likewise the row count after adding.
+            For i As Integer = 1 To n
+                dr = dt.AddNew(1)
+                dr.Item("selected") = False
+                dr.Item("roomID") = row("ID")
+                dr.Item("lfID") = row("louID")
+                dr.Item("senID") = i
+                dr.Item("sortID") = i '默认序号相同
+                dr.Item("ID") = dt.DataRows.Count
+            Next
+        ElseIf btn_sx.Text = "修改房间" Then
+            e.Form.Text = "修改房间"
+            e.Form.Controls("fjDelet").Visible = True
+            e.Form.Controls("fjSave").Text = "修改"
+            ' The list item Name is taken as the room ID, and position is ID minus one.
+            table.Position = lv.Current.Name - 1
+            ' At level 1 the selected node is the building. At level 2 the building is its parent.
+            Select Case tree.SelectedNode.Level
+                Case 1
+                    louCB.Value = CType(tree.SelectedNode, Foxtable.CustomTreeNodeProperty).Text
+                Case 2
+                    louCB.Value = CType(tree.SelectedNode.ParentNode, Foxtable.CustomTreeNodeProperty).Text
+            End Select
+            fangCB.Value = lv.Current.Group
+        End If
+    End Sub
+    Sub A0vEVXxzyRcM3F6hF(ByVal e As Foxtable.FormEventArgs)
+        ' Drops every unsaved change in both tables, including a room and its ten fee rows added
+        ' on open.
+        OO_00oOO.DataTables("fangwuTable").RejectChanges()
+        OO_00oOO.DataTables("CostSetting").RejectChanges()
+    End Sub
+End Module
