@@ -6,7 +6,7 @@ Imports SWF = System.Windows.Forms
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module Ui
-    Private ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
     Private _thread As Thread
     Private _timer As SWF.Timer
     Private ReadOnly Answers As New Queue(Of String)

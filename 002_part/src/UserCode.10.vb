@@ -215,7 +215,7 @@ Partial Module UserCode
                 Dim Row_add As Row = fangwutable.AddNew
                 Row_add("ID") = OO_00oOO.DataTables("fangwuTable").DataRows.Count
                 Row_add("fuID") = fang_System.SelectedNode.Name
-                Row_add("fuID") = fang_System.SelectedNode.Name
+                Row_add("louID") = fang_System.SelectedNode.Name
                 Row_add("fwName") = textname.Value
 
                 Row_add("housingType") = "单间"

@@ -16,4 +16,19 @@ Partial Public Module UserCode
         End If
     End Sub
 
+    '定位: 图标列表中选中的房间成为当前房间(Tables("fangwuTable").Current)
+    Public Sub qdwz_Click(ByVal e As Foxtable.ControlEventArgs)
+        Dim lvw As Foxtable.WinForm.ListView = e.Form.Controls("fwLvw")
+        If lvw.Current Is Nothing Then Exit Sub
+        Dim fwTable As Foxtable.Table = Tables("fangwuTable")
+        fwTable.Position = fwTable.FindRow(CType(lvw.Current.Tag, Foxtable.DataRow))
+    End Sub
+
+    '双击房间图标: 定位该房间并打开房间管理
+    Public Sub fwLvw_DoubleClick(ByVal e As Foxtable.ControlEventArgs)
+        Dim btn As Foxtable.WinForm.Button = e.Form.Controls("qdwz")
+        btn.PerformClick()
+        Forms("房间管理").Open()
+    End Sub
+
 End Module

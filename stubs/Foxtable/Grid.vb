@@ -276,13 +276,21 @@ End Namespace
 
 Namespace Foxtable.WinForm
 
-    ''' <summary>A grid on a form: Tables("Form_Control") is its Table. table="…" shows a project table; otherwise code gives it a builder's DataSource. part="…" takes its grid and data events.</summary>
+    ''' <summary>A grid on a form: Tables("Form_Control") is its Table. table="…" shows a copy of a project table, view="…" a table's main view itself; otherwise code gives it a builder's DataSource. part="…" takes its grid and data events.</summary>
     Public Class TableControl
         Inherits Control
         Friend ReadOnly View As Foxtable.Table
+        Private ReadOnly _ownView As Boolean
 
         Friend Sub New(form As Form, def As XElement)
             MyBase.New(form, def, New GridView())
+            If def.Attribute("view") IsNot Nothing Then
+                View = Host.FindTable(CStr(def.Attribute("view")))
+                View.Grid = Me
+                Grid.Bind(View)
+                Return
+            End If
+            _ownView = True
             Dim gridName = form.Name & "_" & Name
             Dim part = CStr(def.Attribute("part"))
             Dim src = CStr(def.Attribute("table"))
@@ -307,7 +315,7 @@ Namespace Foxtable.WinForm
         End Property
 
         Friend Sub Detach()
-            View.DataTable.Views.Remove(View)
+            If _ownView Then View.DataTable.Views.Remove(View) Else View.Grid = Nothing
             Grid.Bind(Nothing)
         End Sub
 

@@ -439,6 +439,7 @@ Namespace Foxtable.WinForm
         ''' <summary>After the form is built: the bound value is read and later changes are compared with it.</summary>
         Friend Overridable Sub Loaded()
             If Def.Attribute("bind") IsNot Nothing Then BindingField = CStr(Def.Attribute("bind"))
+            If Def.Attribute("strip") IsNot Nothing Then ContextStrip = Form.Strips(CStr(Def.Attribute("strip")))
             LastValue = Value
         End Sub
 

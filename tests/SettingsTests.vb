@@ -1,0 +1,52 @@
+Public Class SettingsTests
+
+    <Fact>
+    Public Sub S2_wizard_creates_building_floors_rooms_and_their_fee_rows()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Dim b = Fixture.Building("一号楼", 2, 3)
+                   Assert.NotNull(b)
+                   Dim fw = DataTables("fangwuTable")
+                   Assert.Equal(2, fw.Select("levelType = '楼层' and louID = " & b("ID")).Count)
+                   Dim rooms = fw.Select("levelType = '房间' and louID = " & b("ID"), "ID")
+                   Assert.Equal({"101房", "102房", "103房", "201房", "202房", "203房"}, rooms.Select(Function(r) CStr(r("fwName"))).ToArray())
+                   Assert.Equal(10, DataTables("CostSetting").Select("lfID = 0 and roomID = " & b("ID")).Count)
+                   Assert.Equal(10, DataTables("CostSetting").Select("roomID = " & rooms(0)("ID") & " and lfID = " & b("ID")).Count)
+                   Assert.True(Ui.Said("添加楼房成功"))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub S1_tree_strip_adds_building_floor_and_room()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   Dim f = Forms("基础设置")
+                   f.Open()
+                   f.Controls("btn_tree").PerformClick()
+                   Dim tree As WinForm.TreeView = f.Controls("fwTree")
+                   Dim menu = f.Strips("楼房树右键菜单")
+                   tree.SelectedNode = tree.Nodes(0)
+                   menu.Items("新增楼房").PerformClick()
+                   Forms("编辑楼房").Controls("TextName").Value = "一号楼"
+                   Forms("编辑楼房").Controls("确定").PerformClick()
+                   Dim b = DataTables("fangwuTable").Find("fwName = '一号楼'")
+                   Assert.Equal("楼房", b("levelType"))
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0)
+                   menu.Items("新增楼层").PerformClick()
+                   Forms("编辑楼房").Controls("TextName").Value = "1层"
+                   Forms("编辑楼房").Controls("确定").PerformClick()
+                   Dim floor = DataTables("fangwuTable").Find("fwName = '1层'")
+                   Assert.Equal({b("ID"), b("ID"), "楼层"}, {floor("fuID"), floor("louID"), floor("levelType")})
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+                   menu.Items("新增房间").PerformClick()
+                   Forms("编辑房间").Controls("fwName").Value = "101"
+                   Forms("编辑房间").Controls("fjSave").PerformClick()
+                   Dim room = Fixture.Room("101")
+                   Assert.Equal({floor("ID"), b("ID")}, {room("fuID"), room("louID")})
+                   Assert.Equal(10, DataTables("CostSetting").Select("roomID = " & room("ID") & " and lfID = " & b("ID")).Count)
+                   Host.Open(dir)
+                   Assert.Equal(3, DataTables("fangwuTable").DataRows.Count)
+               End Sub)
+    End Sub
+
+End Class
