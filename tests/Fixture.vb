@@ -17,4 +17,44 @@ Public Module Fixture
         Return DataTables("fangwuTable").Find("fwName = '" & name & "' and levelType = '房间'")
     End Function
 
+    ''' <summary>Sets fee item senID of a building's template row (lfID = 0) and confirms it, as 基础设置's fee grid does; 007_My spreads it to the rooms.</summary>
+    Public Sub Fee(building As DataRow, senID As Integer, name As String, type As String, price As Double, unit As String, Optional cycle As Integer = 1)
+        Dim r = DataTables("CostSetting").Find("lfID = 0 and roomID = " & building("ID") & " and senID = " & senID)
+        r("freeName") = name
+        r("freeType") = type
+        r("Price") = price
+        r("Unit") = unit
+        r("chargeCycle") = cycle
+        r("selected") = True
+        r("OKfree") = True
+        DataTables("CostSetting").Save()
+    End Sub
+
+    ''' <summary>A tenant moves into the room: an active contract from checkIn for term months and its customer; the room becomes current and rented.</summary>
+    Public Sub CheckIn(room As DataRow, tenant As String, checkIn As Date, Optional term As Integer = 12)
+        Dim c = DataTables("customerInfo").AddNew()
+        c("ID") = c("_Identify")
+        c("customerName") = tenant
+        c("addDate") = checkIn
+        Dim rm = DataTables("RentManagement").AddNew()
+        rm("ID") = rm("_Identify")
+        rm("roomID") = room("ID")
+        rm("customerID") = c("ID")
+        rm("ContractStatus") = True
+        rm("CheckInDate") = checkIn
+        rm("Term") = term
+        room("rentalState") = True
+        For Each t In {"customerInfo", "RentManagement", "fangwuTable"}
+            DataTables(t).Save()
+        Next
+        Tables("RentManagement").Position = Tables("RentManagement").FindRow(rm)
+        Tables("customerInfo").Position = Tables("customerInfo").FindRow(c)
+        Current(room)
+    End Sub
+
+    ''' <summary>Makes the room the current row of fangwuTable.</summary>
+    Public Sub Current(room As DataRow)
+        Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(room)
+    End Sub
+
 End Module

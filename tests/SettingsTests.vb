@@ -49,4 +49,16 @@ Public Class SettingsTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub Fee_template_spreads_to_the_rooms_of_the_building()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Dim b = Fixture.Building("一号楼", 1, 2)
+                   Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
+                   Dim rows = DataTables("CostSetting").Select("lfID = " & b("ID") & " and senID = 1")
+                   Assert.Equal(2, rows.Count)
+                   Assert.All(rows, Sub(r) Assert.Equal({"租金", "800", "True"}, {CStr(r("freeName")), CStr(r("Price")), CStr(r("OKfree"))}))
+               End Sub)
+    End Sub
+
 End Class
