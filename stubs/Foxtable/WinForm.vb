@@ -10,7 +10,8 @@ Namespace Foxtable.WinForm
         Friend Shared ReadOnly EventNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
             "Click", "DoubleClick", "ValueChanged", "CheckedChanged", "SelectedIndexChanged", "SelectedPageChanged",
             "TextChanged", "Enter", "Leave", "DropDown", "AfterSelect", "AfterTreeNodeEdit", "MouseDown", "ItemClick",
-            "LinkClick", "DropDownClosed", "Formatting", "RowMouseHover", "AfterLoad", "AfterOpen", "BeforeClose", "AfterClose"}
+            "LinkClick", "DropDownClosed", "Formatting", "RowMouseHover", "AfterLoad", "AfterOpen", "BeforeClose", "AfterClose",
+            "BeforeGetImage"}
         Friend ReadOnly Def As XElement
         Friend ReadOnly Part As String
         Friend Window As SWF.Form
