@@ -4,8 +4,10 @@ Public Class MainWindowTests
     Public Sub M1_menu_opens_forms()
         Ui.Run(Sub()
                    Ui.OpenProject()
-                   Host.Window.ClickMenu("关于")
-                   Assert.True(Forms("关于").Opened)
+                   For Each name In {"关于", "客服", "注册信息", "锁屏管理"}
+                       Host.Window.ClickMenu(name)
+                       Assert.True(Forms(name).Opened, name)
+                   Next
                End Sub)
     End Sub
 
