@@ -27,6 +27,14 @@ Namespace Foxtable
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(p))
             If append Then IO.File.AppendAllText(p, text, encoding) Else IO.File.WriteAllText(p, text, encoding)
         End Sub
+
+        Public Function DirectoryExists(path As String) As Boolean
+            Return IO.Directory.Exists(Local(path))
+        End Function
+
+        Public Sub CreateDirectory(path As String)
+            IO.Directory.CreateDirectory(Local(path))
+        End Sub
     End Class
 
     ''' <summary>Hands a file or link to the system (xdg-open); a missing handler shows the system's error.</summary>
