@@ -1,0 +1,324 @@
+' Daily board (日常管理), home dashboard (首页欢迎), reminders (提醒窗口) and the launchers.
+Public Class DailyTests
+
+    ''' <summary>
+    ''' 001_part's Waterfee events look up the forms 房间管理 and 收费详情 (other areas'). Where the
+    ''' project does not hold them yet, an empty form file of that name stands in, so that charges
+    ''' can be written.
+    ''' </summary>
+    Private Sub OtherAreaForms(dir As String)
+        Dim missing = False
+        For Each f In {"房间管理", "收费详情"}
+            Dim p = IO.Path.Combine(dir, "forms", f & ".xml")
+            If Not IO.File.Exists(p) Then
+                IO.File.WriteAllText(p, "<form name=""" & f & """/>")
+                missing = True
+            End If
+        Next
+        If missing Then Host.Open(dir)
+    End Sub
+
+    ''' <summary>A charge (or refund) slip of one line for the room's active contract, written as 收费记账's btn_收费 (A7ucfQ9jWnrDHOIYH) writes it.</summary>
+    Private Sub Charge(room As DataRow, freeName As String, amount As Double, day As Date, Optional booked As Boolean = False, Optional opType As String = "收费")
+        Dim rm = DataTables("RentManagement").Find("roomID = " & room("ID") & " and ContractStatus = 1")
+        Dim serial = Format(day, "yyyyMMdd") & DataTables("Waterfee").DataRows.Count
+        Dim w = DataTables("Waterfee").AddNew()
+        w("ID") = DataTables("Waterfee").DataRows.Count
+        w("louID") = room("louID")
+        w("roomID") = room("ID")
+        w("rentID") = rm("ID")
+        w("ChargeType") = opType
+        w("Receivable") = amount
+        w("paid") = amount
+        w("payDate") = day
+        w("payment") = "现金"
+        w("Serial") = serial
+        w("opType") = opType
+        w("PrintTimes") = "打印"
+        w("Houston") = booked
+        Dim d = DataTables("ChargeDetails").AddNew()
+        d("ID") = d("_Identify")
+        d("louID") = room("louID")
+        d("roomID") = room("ID")
+        d("rentID") = rm("ID")
+        d("Serial") = serial
+        d("freeName") = freeName
+        d("price") = amount
+        d("shuliang") = 1
+        d("xiaoji") = amount
+        d("addDate") = day
+        d("opType") = opType
+        d("Houston") = booked
+        DataTables("ChargeDetails").Save()
+        DataTables("Waterfee").Save()
+    End Sub
+
+    Private Function Texts(lvw As WinForm.ListView) As String()
+        Return Enumerable.Range(0, lvw.Rows.Count).Select(Function(i) lvw.Rows(i).Text).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub M5_navigation_bar_and_launchers_open_forms()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Fixture.Building("一号楼", 1, 2)
+                   Dim top = Forms("Top")
+                   MainTable = Tables("Waterfee")
+                   top.Controls("首页欢迎").PerformClick()
+                   Assert.True(Forms("首页欢迎").Opened)
+                   Assert.Equal("fangwuTable", MainTable.Name)
+                   top.Controls("基础设置").PerformClick()
+                   Assert.True(Forms("基础设置").Opened)
+                   top.Controls("办公OA").PerformClick()
+                   Assert.True(Forms("省事宝").Opened)
+                   Dim home = Forms("首页欢迎")
+                   home.Controls("新增楼房").PerformClick()
+                   Assert.True(Forms("新增楼房").Opened)
+                   MainTable = Tables("Waterfee")
+                   home.Controls("未租房屋").PerformClick()
+                   Assert.Equal("fangwuTable", MainTable.Name)
+                   Assert.True(Forms("日常管理").Opened)
+                   Assert.Equal("未租", Forms("日常管理").Controls("fwFilter").Value)
+                   Assert.Equal("共: 2 间", Forms("日常管理").Controls("LabCount").Text)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub H1_dashboard_sums_charges_and_links_open_the_board()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   OtherAreaForms(dir)
+                   Fixture.Building("一号楼", 1, 2)
+                   Dim room = Fixture.Room("101房")
+                   Fixture.CheckIn(room, "张三", Today.AddMonths(-1))
+                   Charge(room, "租金", 300, Today, True)
+                   Charge(room, "水费", 200, Today)
+                   Charge(room, "押金", -50, Today, True, "退费")
+                   Charge(room, "押金", -20, Today, False, "退费")
+                   Dim jan1 = New Date(Today.Year, 1, 1)
+                   Charge(room, "租金", 1000, jan1, True)
+                   Charge(room, "租金", 5000, Today.AddYears(-1), True)
+                   Forms("首页欢迎").Open()
+                   Dim bar As WinForm.TopicBar = Forms("首页欢迎").Controls("TopicBar1")
+                   Dim day = bar.Pages("今日收费统计")
+                   Dim inToday = If(Today = jan1, 1000, 0)
+                   Assert.Equal("已进账收入总计 : " & 300 + inToday & " 元", day.Links("已进账收入总计").Text)
+                   Assert.Equal("未进账收入总计 : 200 元", day.Links("未进账收入总计").Text)
+                   Assert.Equal("已进账支出总计 : -50 元", day.Links("已进账支出总计").Text)
+                   Assert.Equal("未进账支出总计 : -20 元", day.Links("未进账支出总计").Text)
+                   Assert.Equal("未进账利润总计 : 180 元", day.Links("未进账利润").Text)
+                   Assert.Equal("已进账利润总计 : " & 250 + inToday & " 元", day.Links("已进账利润").Text)
+                   Dim inMonth = If(Today.Month = 1, 1000, 0)
+                   Assert.Equal("已进账利润总计 : " & 250 + inMonth & " 元", bar.Pages("本月收费统计").Links("已进账利润").Text)
+                   Assert.Equal("已进账收入总计 : 1300 元", bar.Pages("本年收费统计").Links("已进账收入总计").Text)
+                   bar.Pages("今日收费统计").Links("未进账利润").PerformClick()
+                   Dim board = Forms("日常管理")
+                   Assert.True(board.Opened)
+                   Assert.Equal("待进账", board.Controls("fwFilter").Value)
+                   Assert.Equal({"101房"}, Texts(board.Controls("fwLvw")))
+                   bar.Pages("帮助").Links("help3").PerformClick()
+                   Assert.Equal("http://www.helpdesk.example/help.html", Foxtable.Process.LastStarted)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub H2_reminders_count_rooms_and_open_the_board()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Fixture.Building("一号楼", 1, 3)
+                   Fixture.CheckIn(Fixture.Room("101房"), "张三", Today)
+                   Fixture.Room("102房")("flagState") = True
+                   DataTables("fangwuTable").Save()
+                   Forms("首页欢迎").Open()
+                   Forms("首页欢迎").Controls("房态提醒").PerformClick()
+                   Dim grid As WinForm.TableControl = Forms("提醒窗口").Controls("Table1")
+                   Dim counts = grid.Table.Rows.ToDictionary(Function(r) CStr(r("提醒项目")), Function(r) CStr(r("统计")))
+                   Assert.Equal("1 间", counts("已租房屋"))
+                   Assert.Equal("2 间", counts("未租房屋"))
+                   Assert.Equal("3 间", counts("全部房屋"))
+                   Assert.Equal("1 间", counts("标记房屋"))
+                   grid.DoubleClickCell(4, "提醒项目")
+                   Dim board = Forms("日常管理")
+                   Assert.Equal({"未租", "图标"}, {board.Controls("fwFilter").Value, board.Controls("fwListStyle").Value})
+                   Assert.Equal({"102房", "103房"}, Texts(board.Controls("fwLvw")))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub D1_board_shows_rooms_by_building_floor_and_status()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Fixture.Building("一号楼", 2, 2)
+                   Fixture.CheckIn(Fixture.Room("101房"), "张三", Today)
+                   Fixture.Building("二号楼", 1, 3)
+                   Dim f = Forms("日常管理")
+                   f.Open()
+                   Dim lvw As WinForm.ListView = f.Controls("fwLvw")
+                   Assert.Equal({"101房", "102房", "201房", "202房"}, Texts(lvw))
+                   Assert.Equal("第1层  ( 2间  )  ", lvw.Groups(0).Text)
+                   Assert.Equal("第2层", lvw.Rows(2).Group)
+                   f.Controls("fwFilter").Value = "已租"
+                   Assert.Equal({"101房"}, Texts(lvw))
+                   Assert.Equal("共: 1 间", f.Controls("LabCount").Text)
+                   f.Controls("fwFilter").Value = "全部"
+                   f.Controls("fwLouCeng").Value = "第2层"
+                   Assert.Equal({"201房", "202房"}, Texts(lvw))
+                   f.Controls("fwLouFang").SelectedIndex = 1
+                   Assert.Equal("全部", f.Controls("fwLouCeng").Value)
+                   Assert.Equal({"101房", "102房", "103房"}, Texts(lvw))
+                   Assert.Equal("共: 3 间", f.Controls("LabCount").Text)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub D2_table_view_lists_rooms_tenants_fees_and_prints()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Dim b = Fixture.Building("一号楼", 1, 2)
+                   Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
+                   Fixture.CheckIn(Fixture.Room("102房"), "李四", New Date(2025, 3, 1), 6)
+                   Dim f = Forms("日常管理")
+                   f.Open()
+                   f.Controls("fwListStyle").Value = "列表"
+                   Assert.Equal("表格", f.Controls("TabControl1").SelectedPage.Text)
+                   f.Controls("btn_bgsx").PerformClick()
+                   Dim t = Tables("日常管理_房屋情况表")
+                   Assert.Equal(2, t.Rows.Count)
+                   Assert.Equal({"第1层", "102房", "李四", "6 个月", "800"}, {t.Rows(1)("lcName"), t.Rows(1)("fwName"), t.Rows(1)("customerName"), t.Rows(1)("Term"), CStr(t.Rows(1)("租金"))})
+                   Assert.Equal("", t.Rows(0)("customerName"))
+                   Assert.Equal("共: 2 间", f.Controls("LabCount").Text)
+                   f.Strips("房屋查询").Items("打印表格").PerformClick()
+                   Dim printed = IO.File.ReadAllText(Printer.LastFile)
+                   Assert.Contains("李四", printed)
+                   Assert.Contains("101房", printed)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub D3_status_check_recomputes_arrears_from_charges()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   OtherAreaForms(dir)
+                   Dim b = Fixture.Building("一号楼", 1, 2)
+                   Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
+                   Fixture.Fee(b, 2, "押金", "押金", 1000, "元")
+                   Dim room = Fixture.Room("101房")
+                   Fixture.CheckIn(room, "张三", Today)
+                   Dim f = Forms("日常管理")
+                   f.Open()
+                   Assert.True(room("chargeState"))
+                   Assert.Equal(2, DataTables("CostSetting").Select("roomID = " & room("ID") & " and chargeState = 1").Count)
+                   f.Controls("fwFilter").Value = "欠费"
+                   Assert.Equal({"101房"}, Texts(f.Controls("fwLvw")))
+                   Charge(room, "租金", 800, Today, True)
+                   Charge(room, "押金", 1000, Today, True)
+                   f.Controls("Btn_状态检查").PerformClick()
+                   Assert.False(room("chargeState"))
+                   Assert.Empty(Texts(f.Controls("fwLvw")))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Status_check_due_dates_by_reminder_mode_and_deposit_once()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   OtherAreaForms(dir)
+                   Dim b = Fixture.Building("一号楼", 1, 4)
+                   Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
+                   Fixture.Fee(b, 2, "押金", "押金", 1000, "元")
+                   Dim rooms = {"101房", "102房", "103房", "104房"}.Select(Function(n) Fixture.Room(n)).ToArray()
+                   ' 101: natural month, paid a month ago; 102: natural month, paid today, 40 days notice;
+                   ' 103: lease month, paid today, 40 days notice; 104: lease month, paid today, no notice.
+                   Dim paid = {Today.AddMonths(-1), Today, Today, Today}
+                   For i = 0 To 3
+                       rooms(i)("reminderMode") = If(i < 2, "按自然月提醒", "按租赁月提醒")
+                       rooms(i)("tiqianDay") = If(i = 3, 0, 40)
+                       Fixture.CheckIn(rooms(i), "租客" & i, Today.AddYears(-2), 36)
+                       Charge(rooms(i), "租金", 800, paid(i), True)
+                       Charge(rooms(i), "押金", 1000, Today.AddYears(-2), True)
+                   Next
+                   Forms("日常管理").Open()
+                   Assert.Equal({True, False, True, False}, rooms.Select(Function(r) CBool(r("chargeState"))).ToArray())
+                   Assert.Empty(DataTables("CostSetting").Select("freeName = '押金' and chargeState = 1"))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Status_check_contract_expiry_and_unbooked_charges()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   OtherAreaForms(dir)
+                   Fixture.Building("一号楼", 1, 3)
+                   Dim rooms = {"101房", "102房", "103房"}.Select(Function(n) Fixture.Room(n)).ToArray()
+                   ' 101 ends in 20 days with 30 days notice; 102 ended a month ago; 103 ends in a year.
+                   rooms(0)("tiqianDay") = 30
+                   Fixture.CheckIn(rooms(0), "甲", Today.AddDays(20).AddMonths(-12), 12)
+                   Fixture.CheckIn(rooms(1), "乙", Today.AddMonths(-13), 12)
+                   Fixture.CheckIn(rooms(2), "丙", Today, 12)
+                   Charge(rooms(0), "租金", 800, Today, False)
+                   Charge(rooms(1), "租金", 800, Today, True)
+                   Forms("日常管理").Open()
+                   Assert.Equal({True, True, False}, rooms.Select(Function(r) CBool(r("contractStatus"))).ToArray())
+                   Assert.Equal({True, False, False}, rooms.Select(Function(r) CBool(r("IsHouston"))).ToArray())
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub D4_room_menu_tooltip_and_locate()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Fixture.Building("一号楼", 1, 2)
+                   Fixture.CheckIn(Fixture.Room("102房"), "李四", Today)
+                   Dim f = Forms("日常管理")
+                   f.Open()
+                   Dim lvw As WinForm.ListView = f.Controls("fwLvw")
+                   lvw.ClickRow(1)
+                   Assert.Equal("102房", Tables("fangwuTable").Current("fwName"))
+                   lvw.HoverRow(1)
+                   Assert.StartsWith("一号楼 - 第1层 - 102房", lvw.Rows(1).ToolTipText)
+                   Assert.Contains("客户姓名 : 李四", lvw.Rows(1).ToolTipText)
+                   Dim menu = f.Strips("房间菜单")
+                   menu.Items("房间信息").PerformClick()
+                   Assert.Equal("102房", Forms("编辑房间").Controls("fwName").Value)
+                   Forms("编辑房间").Close()
+                   menu.Items("文件柜").PerformClick()
+                   Assert.True(Forms("文件柜").Opened)
+                   Assert.EndsWith("102房", Forms("文件柜").Controls("Lab_路径").Text)
+                   lvw.Position = 0
+                   f.Controls("qdwz").PerformClick()
+                   Assert.Equal("101房", Tables("fangwuTable").Current("fwName"))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub X5_documents_folder_and_room_file_cabinet_open_through_the_system()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   Fixture.Building("一号楼", 1, 1)
+                   Forms("省事宝").Open()
+                   Forms("省事宝").Controls("资料文件夹").PerformClick()
+                   Dim docs = IO.Path.Combine(dir, "资料文件夹")
+                   Assert.True(IO.Directory.Exists(docs))
+                   Assert.Equal(docs, Foxtable.Process.LastStarted)
+                   Fixture.Current(Fixture.Room("101房"))
+                   Forms("文件柜").Open()
+                   Dim cabinet = IO.Path.Combine(dir, "文件柜", "一号楼", "101房")
+                   Assert.True(IO.Directory.Exists(cabinet))
+                   Assert.Equal(cabinet, Foxtable.Process.LastStarted)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub W1_meter_reading_needs_a_metered_fee()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Dim b = Fixture.Building("一号楼", 1, 1)
+                   Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
+                   Forms("首页欢迎").Open()
+                   Forms("首页欢迎").Controls("btn_水电抄表").PerformClick()
+                   Assert.True(Ui.Said("您还没有设置水电表"))
+                   Assert.False(Forms("日常管理").Opened)
+               End Sub)
+    End Sub
+
+End Class
