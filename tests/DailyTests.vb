@@ -195,6 +195,31 @@ Public Class DailyTests
     End Sub
 
     <Fact>
+    Public Sub Table_view_keeps_to_the_chosen_floor_under_every_status()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Fixture.Building("一号楼", 2, 1)
+                   ' Both rooms (one on each floor) are flagged, expired and unbooked; the status check leaves unrented rooms alone.
+                   For Each n In {"101房", "201房"}
+                       For Each c In {"flagState", "contractStatus", "IsHouston"}
+                           Fixture.Room(n)(c) = True
+                       Next
+                   Next
+                   DataTables("fangwuTable").Save()
+                   Dim f = Forms("日常管理")
+                   f.Open()
+                   f.Controls("fwListStyle").Value = "列表"
+                   f.Controls("fwLouCeng").Value = "第2层"
+                   Dim shown As New List(Of String)
+                   For Each status In {"已标记", "已到期", "待进账"}
+                       f.Controls("fwFilter").Value = status
+                       shown.Add(status & ":" & String.Join(",", Tables("日常管理_房屋情况表").Rows.Select(Function(r) CStr(r("fwName")))))
+                   Next
+                   Assert.Equal({"已标记:201房", "已到期:201房", "待进账:201房"}, shown)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub D3_status_check_recomputes_arrears_from_charges()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()

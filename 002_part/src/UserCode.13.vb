@@ -156,13 +156,13 @@ Partial Public Module UserCode
                         filter = "[fuID] = " & floorRow("ID") & "and usingState = 1 and levelType = '房间' and flagState = 1"
 
                     Case "已到期"
-                        filter = "[louID] = " & levelRow("ID") & "and usingState = 1 and levelType = '房间' and contractStatus = 1"
+                        filter = "[fuID] = " & floorRow("ID") & "and usingState = 1 and levelType = '房间' and contractStatus = 1"
 
                     Case "待进账"
-                        filter = "[louID] = " & levelRow("ID") & "and usingState = 1 and levelType = '房间' and IsHouston = 1"
+                        filter = "[fuID] = " & floorRow("ID") & "and usingState = 1 and levelType = '房间' and IsHouston = 1"
 
                     Case "已标记"
-                        filter = "[louID] = " & levelRow("ID") & "and usingState = 1 and levelType = '房间' and flagState = 1"
+                        filter = "[fuID] = " & floorRow("ID") & "and usingState = 1 and levelType = '房间' and flagState = 1"
                 End Select
             End If
         End If
