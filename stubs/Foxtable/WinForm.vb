@@ -413,7 +413,8 @@ Namespace Foxtable.WinForm
         Friend Sub ReadBound()
             If _bound Is Nothing Then Return
             Dim cur = _bound.Current
-            Dim v = If(cur Is Nothing, Nothing, cur(_binding.Substring(_binding.LastIndexOf("."c) + 1)))
+            Dim col = _binding.Substring(_binding.LastIndexOf("."c) + 1)
+            Dim v = If(cur Is Nothing OrElse cur.IsNull(col), Nothing, cur(col))
             Suppress += 1
             Try
                 ShowValue(v)
