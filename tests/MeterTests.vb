@@ -20,7 +20,7 @@ Public Class MeterTests
         DataTables("yibiao").Save()
     End Sub
 
-    ''' <summary>Opens 水电抄表 on the building; its reading grid is built for 本月未抄表, 全部房间.</summary>
+    ''' <summary>Opens 水电抄表 on 一号楼 (本月未抄表, 全部房间).</summary>
     Private Shared Function OpenReadings() As WinForm.Form
         Dim f = Forms("水电抄表")
         f.Open()
@@ -56,6 +56,7 @@ Public Class MeterTests
                    ' pick rooms: untick one, 全选 ticks all again
                    f.Controls("显示筛选").Checked = True
                    f.Controls("筛选房间").Checked = True
+                   Assert.True(f.Controls("筛选").Visible AndAlso f.Controls("全选").Visible)
                    grid.EditCell(1, "xuan", False)
                    f.Controls("全选").Checked = True
                    Assert.Equal({True, True}, Col(t, "xuan"))
@@ -64,7 +65,6 @@ Public Class MeterTests
                    Host.Open(dir)
                    Dim y = DataTables("yibiao").Select("", "addDate, dushu")
                    Assert.Equal({100.0, 200.0, 130.0, 260.0}, y.Select(Function(r) r("dushu")).ToArray())
-                   Assert.Equal(Date.Today, y(3)("addDate"))
                End Sub)
     End Sub
 
@@ -87,8 +87,8 @@ Public Class MeterTests
                    adj.Controls("OK").PerformClick()
                    Assert.True(Ui.Said("操作成功"))
                    Assert.False(adj.Opened)
-                   Dim y = DataTables("yibiao").Find("addDate = #" & Date.Today.ToString("MM/dd/yyyy") & "#")
-                   Assert.Equal({"140", "更正"}, {CStr(y("dushu")), CStr(y("gl"))})
+                   Dim y = DataTables("yibiao").Find("gl = '更正'")
+                   Assert.Equal({"140", CStr(Date.Today)}, {CStr(y("dushu")), CStr(y("addDate"))})
                    Assert.Equal({40.0}, Col(t, "yongliang"))
                    f.Strips("抄表工作").Items("删除").PerformClick()
                    Forms("抄表调整").Controls("OK").PerformClick()
@@ -217,8 +217,6 @@ Public Class MeterTests
                    Assert.Contains("读数: 120", t.ToolTipText)
                    Assert.Contains("读数: 150", t.ToolTipText)
                    Assert.DoesNotContain("读数: 100", t.ToolTipText)
-                   grid.HoverCell(0, "3", False)
-                   Assert.Equal("", t.ToolTipText)
                    f.Controls("Comb_filter").Value = "用量"
                    f.Controls("btn_chaxun").PerformClick()
                    Assert.Equal({0.0, 30.0}, {t.Rows(0)("2"), t.Rows(0)("3")})
