@@ -180,7 +180,7 @@ Public Class MeterTests
 
     ''' <summary>The colour the grid paints near the lower left corner of a cell.</summary>
     Private Shared Function CellColor(f As WinForm.Form, grid As String, row As Integer, col As String) As Integer
-        Ui.Pump(100)
+        Ui.Pump(300)
         Dim g = f.BaseForm.Controls.Find(grid, True).OfType(Of System.Windows.Forms.DataGridView).First()
         Dim r = g.GetCellDisplayRectangle(g.Columns(col).Index, row, False)
         Using bmp As New System.Drawing.Bitmap(g.Width, g.Height)
