@@ -159,6 +159,37 @@ Public Class ChargeTests
     End Sub
 
     <Fact>
+    Public Sub F7_temporary_charges()
+        Ui.Run(Sub()
+                   Dim dir = Ui.OpenProject()
+                   Dim room = RentedRoom()
+                   Fixture.Fee(DataTables("fangwuTable").Find("fwName = '一号楼'"), 4, "维修费", "临时收费", 120, "元/次")
+                   Dim f = OpenCharge(room)
+                   Assert.Equal(-1, Tables("收费管理_ChTable").FindRow("freeName = '维修费'"))
+                   f.Controls("临时收费").PerformClick()
+                   Dim t = Forms("临时收费")
+                   Assert.Equal(1, Tables("临时收费_settingTable").Rows.Count)
+                   t.Close()
+                   Assert.Equal(0, DataTables("Waterfee").DataRows.Count)
+                   f.Controls("临时收费").PerformClick()
+                   t.Controls("TabControl1").SelectedIndex = 1
+                   Assert.Equal(120.0, CDbl(Tables("临时收费_ChTable").Rows(0)("xiaoji")))
+                   Dim slip = Tables("临时收费_waterTab")
+                   Assert.Equal(1, slip.Rows.Count)
+                   Assert.Equal(120.0, CDbl(slip.Rows(0)("Receivable")))
+                   Dim serial = CStr(slip.Rows(0)("Serial"))
+                   t.Controls("确定收费").PerformClick()
+                   Assert.True(Ui.Said("收费成功"))
+                   Assert.False(t.Opened)
+                   Host.Open(dir)
+                   Assert.Equal(1, DataTables("Waterfee").DataRows.Count)
+                   Assert.Equal("120", CStr(DataTables("Waterfee").Find("Serial = '" & serial & "'")("paid")))
+                   Dim l = DataTables("ChargeDetails").Find("Serial = '" & serial & "'")
+                   Assert.Equal({"维修费", "120", "收费"}, {CStr(l("freeName")), CStr(l("xiaoji")), CStr(l("opType"))})
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub F8_correct_a_charge_slip()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()

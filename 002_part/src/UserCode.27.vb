@@ -85,6 +85,11 @@ Partial Public Module UserCode
         End If
     End Sub
 
+    '收费管理 临时收费: 打开临时收费窗口
+    Public Sub Button_临时收费_Click(ByVal e As Foxtable.ControlEventArgs)
+        Forms("临时收费").Open()
+    End Sub
+
     '收费记账(房间菜单): 打开收费管理, 为当前房间收费
     Public Sub Button_去收费_Click(ByVal e As Foxtable.ControlEventArgs)
         Forms("收费管理").Open()
@@ -97,6 +102,72 @@ Partial Public Module UserCode
         Dim tab As Foxtable.WinForm.TabControl = Forms("收费管理").Controls("TabControl1")
         tab.SelectedIndex = 1
         e.Form.Close()
+    End Sub
+
+    '临时收费 窗体加载: 建立临时收费表, 为当前房间开一张新的收费单(Waterfee.Current), 临时收费记在这张单上
+    Public Sub 临时收费_AfterLoad(ByVal e As Foxtable.FormEventArgs)
+        Dim room As Foxtable.Row = Tables("fangwuTable").Current
+        Dim st As Foxtable.Table = Tables("临时收费_settingTable")
+        st.Filter = "roomID = " & room("ID") & " and freeType = '临时收费' and OKfree = 1"
+        st.ExtendLastCol = True
+
+        Dim TableBuilder As New DataTableBuilder("临时收费表")
+        With TableBuilder
+            .AddDef("select", GetType(Boolean), "", "选")
+            .AddDef("freeID", GetType(Integer), "", "费用ID")
+            .AddDef("roomID", GetType(Integer), 16, "", "房间ID")
+            .AddDef("freeName", GetType(String), 8, "", "费用名称")
+            .AddDef("Price", GetType(Single), "", "单价")
+            .AddDef("shuliang", GetType(Double), "", "数量")
+            .AddDef("Unit", GetType(String), 8, "", "单位")
+            .AddDef("freeType", GetType(String), 8, "", "费用类型")
+            .AddDef("xiaoji", GetType(Double), "", "小计")
+        End With
+        With Tables("临时收费_ChTable")
+            .DataSource = TableBuilder.BuildDataSource
+            .SetColVisibleWidth("freeName|100|Price|80|shuliang|80|Unit|60|xiaoji|100")
+            .AllowEdit = True
+            .ExtendLastCol = True
+            .GrandTotal = True
+            .Cols("xiaoji").GrandTotal = True
+        End With
+
+        Dim sfdan As Foxtable.Row = Tables("Waterfee").AddNew()
+        sfdan("ID") = sfdan.Table.DataTable.DataRows.Count
+        sfdan("louID") = room("louID")
+        sfdan("roomID") = room("ID")
+        sfdan("rentID") = Tables("RentManagement").Current("ID")
+        sfdan("ChargeType") = "收费"
+        sfdan("payDate") = Date.Today
+        sfdan("payment") = "现金"
+        sfdan("Serial") = Format(Now, "yyyyMMddHHmmss")
+        sfdan("opType") = "收费"
+        sfdan("PrintTimes") = "打印"
+    End Sub
+
+    '临时收费 btn_sx: 列出当前房间选定的临时收费项目, 合计(018_My)写入当前收费单
+    Public Sub 临时收费_btn_sx_Click(ByVal e As Foxtable.ControlEventArgs)
+        Dim room As Foxtable.Row = Tables("fangwuTable").Current
+        Dim Tmp_Table As Foxtable.Table = Tables("临时收费_ChTable")
+        Tmp_Table.DataTable.DeleteFor("")
+        For Each cs As Foxtable.DataRow In DataTables("CostSetting").Select("roomID = " & room("ID") & " and freeType = '临时收费' and selected = 1 and OKfree = 1", "sortID")
+            Dim r As Foxtable.Row = Tmp_Table.AddNew()
+            r("select") = True
+            r("freeID") = cs("ID")
+            r("roomID") = cs("roomID")
+            r("freeName") = cs("freeName")
+            r("Price") = cs("Price")
+            r("Unit") = cs("Unit")
+            r("freeType") = cs("freeType")
+            r("shuliang") = 1
+            r("xiaoji") = cs("Price")
+        Next
+        Tmp_Table.Filter = ""
+    End Sub
+
+    '临时收费 关闭: 没有收费(未保存)的临时收费单不保留
+    Public Sub 临时收费_AfterClose(ByVal e As Foxtable.FormEventArgs)
+        DataTables("Waterfee").RejectChanges()
     End Sub
 
 End Module
