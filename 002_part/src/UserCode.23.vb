@@ -297,7 +297,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Alb06YkXE0O2GFOl9(ByVal e As ControlEventArgs)
-        Dim Combo As WinForm.ComboBox = e.Form.Controls("Comb_sdlf")
+        Dim Combo As WinForm.ComboBox = e.Form.Controls("Comb_lslf")
         Dim dp_sdkt As WinForm.DateTimePicker = e.Form.Controls("流水时段开始")
         Dim dp_sdjs As WinForm.DateTimePicker = e.Form.Controls("流水时段结束")
         If Combo.Value = "请选择楼房" Then

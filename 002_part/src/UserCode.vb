@@ -427,7 +427,7 @@ Partial Public Module UserCode
     '请不要修改此段代码前后的“内部代码开始”、“内部代码结束”字符，不能改变GUID值
     '------------内部代码开始 AALoUNICvqlRd4t2S----------------------------------------
     Public Sub AALoUNICvqlRd4t2S(ByVal e As Foxtable.ControlEventArgs)
-        Dim Comb_sdlf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_sdlf")
+        Dim Comb_sdlf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_fjlslf")
         Dim 房间流水开始 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("房间流水开始")
         Dim 房间流水结束 As Foxtable.WinForm.DateTimePicker = e.Form.Controls("房间流水结束")
         ' Uses the same placeholder check as the audit print, so an unselected building prints
