@@ -201,6 +201,7 @@ Namespace Foxtable
     Public Module Printer
         ''' <summary>The file the last print wrote.</summary>
         Public Property LastFile As String
+        Private _count As Integer
 
         Friend Sub PrintTable(t As Table, preview As Boolean)
             Dim p = t.PrintInfo
@@ -230,7 +231,8 @@ Namespace Foxtable
         Friend Sub Output(name As String, body As String, preview As Boolean)
             Dim dir = Host.ProjectDir & "print"
             IO.Directory.CreateDirectory(dir)
-            LastFile = IO.Path.Combine(dir, Format(Now, "yyyyMMdd-HHmmss-fff") & "_" & name & ".txt")
+            _count += 1
+            LastFile = IO.Path.Combine(dir, Format(Now, "yyyyMMdd-HHmmss") & "-" & _count & "_" & name & ".txt")
             IO.File.WriteAllText(LastFile, body, System.Text.Encoding.UTF8)
             If preview Then
                 Dim f As New SWF.Form With {.Text = "打印预览 - " & name, .Width = 800, .Height = 600}
