@@ -1,23 +1,6 @@
 ' Daily board (日常管理), home dashboard (首页欢迎), reminders (提醒窗口) and the launchers.
 Public Class DailyTests
 
-    ''' <summary>
-    ''' 001_part's Waterfee events look up the forms 房间管理 and 收费详情 (other areas'). Where the
-    ''' project does not hold them yet, an empty form file of that name stands in, so that charges
-    ''' can be written.
-    ''' </summary>
-    Private Sub OtherAreaForms(dir As String)
-        Dim missing = False
-        For Each f In {"房间管理", "收费详情"}
-            Dim p = IO.Path.Combine(dir, "forms", f & ".xml")
-            If Not IO.File.Exists(p) Then
-                IO.File.WriteAllText(p, "<form name=""" & f & """/>")
-                missing = True
-            End If
-        Next
-        If missing Then Host.Open(dir)
-    End Sub
-
     ''' <summary>A charge (or refund) slip of one line for the room's active contract, written as 收费记账's btn_收费 (A7ucfQ9jWnrDHOIYH) writes it.</summary>
     Private Sub Charge(room As DataRow, freeName As String, amount As Double, day As Date, Optional booked As Boolean = False, Optional opType As String = "收费")
         Dim rm = DataTables("RentManagement").Find("roomID = " & room("ID") & " and ContractStatus = 1")
@@ -86,8 +69,7 @@ Public Class DailyTests
     <Fact>
     Public Sub H1_dashboard_sums_charges_and_links_open_the_board()
         Ui.Run(Sub()
-                   Dim dir = Ui.OpenProject()
-                   OtherAreaForms(dir)
+                   Ui.OpenProject()
                    Fixture.Building("一号楼", 1, 2)
                    Dim room = Fixture.Room("101房")
                    Fixture.CheckIn(room, "张三", Today.AddMonths(-1))
@@ -223,7 +205,6 @@ Public Class DailyTests
     Public Sub D3_status_check_recomputes_arrears_from_charges()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()
-                   OtherAreaForms(dir)
                    Dim b = Fixture.Building("一号楼", 1, 2)
                    Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
                    Fixture.Fee(b, 2, "押金", "押金", 1000, "元")
@@ -247,7 +228,6 @@ Public Class DailyTests
     Public Sub Status_check_due_dates_by_reminder_mode_and_deposit_once()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()
-                   OtherAreaForms(dir)
                    Dim b = Fixture.Building("一号楼", 1, 4)
                    Fixture.Fee(b, 1, "租金", "固定收费", 800, "元/月")
                    Fixture.Fee(b, 2, "押金", "押金", 1000, "元")
@@ -272,7 +252,6 @@ Public Class DailyTests
     Public Sub Status_check_contract_expiry_and_unbooked_charges()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()
-                   OtherAreaForms(dir)
                    Fixture.Building("一号楼", 1, 3)
                    Dim rooms = {"101房", "102房", "103房"}.Select(Function(n) Fixture.Room(n)).ToArray()
                    ' 101 ends in 20 days with 30 days notice; 102 ended a month ago; 103 ends in a year.

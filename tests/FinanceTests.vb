@@ -2,23 +2,9 @@
 Public Class FinanceTests
     Private ReadOnly Y As Integer = Date.Today.Year
 
-    ' 房间管理 and 收费详情 are other areas' forms; the finance code only asks whether they are open.
-    Private Sub StandIns(dir As String)
-        Dim added = False
-        For Each name In {"房间管理", "收费详情"}
-            Dim p = IO.Path.Combine(dir, "forms", name & ".xml")
-            If Not IO.File.Exists(p) Then
-                IO.File.WriteAllText(p, "<form name=""" & name & """/>")
-                added = True
-            End If
-        Next
-        If added Then Host.Open(dir)
-    End Sub
-
     ' 一号楼 (第1层: 101房 张三, 102房 李四) and four slips: 101房 租金 800 + 水费 30 on 3/5 (not booked),
     ' 102房 租金 900 on 3/10 (booked), a booked refund of 押金 500 to 101房 on 3/20, 101房 租金 800 on 4/2.
-    Private Function Setup(dir As String) As String()
-        StandIns(dir)
+    Private Function Setup() As String()
         Fixture.Building("一号楼", 1, 2)
         Fixture.CheckIn(Fixture.Room("102房"), "李四", New Date(Y - 1, 6, 1))
         Fixture.CheckIn(Fixture.Room("101房"), "张三", New Date(Y - 1, 5, 1))
@@ -90,7 +76,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A1_audit_query_lists_the_slips_of_a_building_month_and_status()
         Ui.Run(Sub()
-                   Dim s = Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Dim s = Setup()
                    Dim f = Finance()
                    Dim t = Tables("财务中心_Table_shenhe")
                    Audit(f, "未进账")
@@ -116,7 +103,7 @@ Public Class FinanceTests
     Public Sub A2_confirming_income_books_the_slip_and_its_lines()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()
-                   Dim s = Setup(dir)
+                   Dim s = Setup()
                    Dim f = Finance()
                    Audit(f, "全部")
                    Dim grid As WinForm.TableControl = f.Controls("Table_shenhe")
@@ -142,7 +129,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A3_audit_detail_shows_steps_and_confirms_a_slip()
         Ui.Run(Sub()
-                   Dim s = Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Dim s = Setup()
                    Dim f = Finance()
                    Audit(f, "全部")
                    CType(f.Controls("Table_shenhe"), WinForm.TableControl).DoubleClickCell(0, "房间名称")
@@ -177,7 +165,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A4_print_audit_report()
         Ui.Run(Sub()
-                   Dim s = Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Dim s = Setup()
                    Dim f = Finance()
                    Audit(f, "全部")
                    f.Controls("btn_审核打印").PerformClick()
@@ -192,7 +181,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A5_charts_show_booked_income_expense_and_profit()
         Ui.Run(Sub()
-                   Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Setup()
                    Dim f = Finance()
                    Link(f, "统计图")
                    Dim march = Tables("财务中心_Table_统计图").Rows(2)
@@ -208,7 +198,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A6_monthly_statistics_per_room_and_fee()
         Ui.Run(Sub()
-                   Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Setup()
                    Dim f = Finance()
                    Link(f, "本月")
                    f.Controls("Comb_bynf").Value = Y
@@ -230,7 +221,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A7_yearly_statistics_and_a_month_in_detail()
         Ui.Run(Sub()
-                   Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Setup()
                    Dim f = Finance()
                    Link(f, "按年")
                    Dim t = Tables("财务中心_Table_annian")
@@ -259,7 +251,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A8_customer_statistics_by_contract_state()
         Ui.Run(Sub()
-                   Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Setup()
                    Fixture.CheckIn(Fixture.Room("102房"), "王五", New Date(Y - 2, 1, 1), 6)
                    DataTables("RentManagement").ReplaceFor("ContractStatus", False, "CheckInDate = #" & New Date(Y - 2, 1, 1) & "#")
                    Dim f = Finance()
@@ -283,7 +276,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A9_period_statistics_per_room()
         Ui.Run(Sub()
-                   Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Setup()
                    Dim f = Finance()
                    Link(f, "时段")
                    f.Controls("时段开始").Value = New Date(Y, 3, 1)
@@ -302,7 +296,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A10_ledger_by_slip()
         Ui.Run(Sub()
-                   Dim s = Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Dim s = Setup()
                    Dim f = Finance()
                    Link(f, "按流水")
                    f.Controls("流水时段开始").Value = New Date(Y, 1, 1)
@@ -326,7 +321,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A11_ledger_by_room()
         Ui.Run(Sub()
-                   Dim s = Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Dim s = Setup()
                    Dim f = Finance()
                    Link(f, "房间流水")
                    f.Controls("房间流水开始").Value = New Date(Y, 1, 1)
@@ -349,7 +345,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub A12_side_menu_switches_pages_and_icons()
         Ui.Run(Sub()
-                   Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Setup()
                    Dim f = Finance()
                    Dim bar As WinForm.TopicBar = f.Controls("TopicBar1")
                    Dim names = {"统计图", "审核进账", "本月", "按年", "押金", "客户信息统计", "时段", "按流水", "房间流水"}
@@ -365,7 +362,8 @@ Public Class FinanceTests
     <Fact>
     Public Sub Booking_a_slip_books_its_lines_by_Serial()
         Ui.Run(Sub()
-                   Dim s = Setup(Ui.OpenProject())
+                   Ui.OpenProject()
+                   Dim s = Setup()
                    DataTables("Waterfee").Find("Serial = '" & s(3) & "'")("Houston") = True
                    Assert.All(DataTables("ChargeDetails").Select("Serial = '" & s(3) & "'"), Sub(d) Assert.True(d("Houston")))
                    Assert.All(DataTables("ChargeDetails").Select("Serial = '" & s(0) & "'"), Sub(d) Assert.False(d("Houston")))
@@ -375,7 +373,7 @@ Public Class FinanceTests
     <Fact>
     Public Sub Prints_refuse_a_placeholder_building()
         Ui.Run(Sub()
-                   StandIns(Ui.OpenProject())
+                   Ui.OpenProject()
                    Dim before = Printer.LastFile
                    Dim f = Finance()
                    For Each page In {"审核进账|btn_审核打印", "时段|时段打印", "房间流水|房间流水打印"}

@@ -50,7 +50,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub Fee_template_spreads_to_the_rooms_of_the_building()
+    Public Sub Fee_template_spreads_to_the_rooms_but_not_to_a_room_set_on_its_own()
         Ui.Run(Sub()
                    Ui.OpenProject()
                    Dim b = Fixture.Building("一号楼", 1, 2)
@@ -58,6 +58,10 @@ Public Class SettingsTests
                    Dim rows = DataTables("CostSetting").Select("lfID = " & b("ID") & " and senID = 1")
                    Assert.Equal(2, rows.Count)
                    Assert.All(rows, Sub(r) Assert.Equal({"租金", "800", "True"}, {CStr(r("freeName")), CStr(r("Price")), CStr(r("OKfree"))}))
+                   rows(0)("IndSetting") = True
+                   rows(0)("Price") = 900
+                   DataTables("CostSetting").Find("lfID = 0 and roomID = " & b("ID") & " and senID = 1")("Price") = 850
+                   Assert.Equal({900.0, 850.0}, {rows(0)("Price"), rows(1)("Price")})
                End Sub)
     End Sub
 

@@ -16,12 +16,17 @@ Partial Public Module UserCode
         End If
     End Sub
 
-    '定位: 图标列表中选中的房间成为当前房间(Tables("fangwuTable").Current)
+    '定位: 图标列表中选中的房间成为当前房间(Tables("fangwuTable").Current), 它的在租合同和租客成为当前合同和租客
     Public Sub qdwz_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim lvw As Foxtable.WinForm.ListView = e.Form.Controls("fwLvw")
         If lvw.Current Is Nothing Then Exit Sub
-        Dim fwTable As Foxtable.Table = Tables("fangwuTable")
-        fwTable.Position = fwTable.FindRow(CType(lvw.Current.Tag, Foxtable.DataRow))
+        Dim room As Foxtable.DataRow = lvw.Current.Tag
+        Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(room)
+        Dim rm As Foxtable.DataRow = DataTables("RentManagement").Find("roomID = " & room("ID") & " and ContractStatus = 1")
+        If rm IsNot Nothing Then
+            Tables("RentManagement").Position = Tables("RentManagement").FindRow(rm)
+            Tables("customerInfo").Position = Tables("customerInfo").FindRow("ID = " & rm("customerID"))
+        End If
     End Sub
 
     '双击房间图标: 定位该房间并打开房间管理

@@ -1,15 +1,11 @@
 Partial Public Module UserCode
 
-    '房间管理窗口加载: 当前房间的在租合同和租客成为当前行, 收费单只显示该合同的, 按钮和标记按房间状态
+    '房间管理窗口加载: 收费单只显示当前房间在租合同的, 按钮和标记按房间状态
     Public Sub 房间管理_AfterLoad(ByVal e As Foxtable.FormEventArgs)
         Dim fwRow As Foxtable.Row = Tables("fangwuTable").Current
         Dim rentID As Integer = 0
         Dim rmRow As Foxtable.DataRow = DataTables("RentManagement").Find("roomID = " & fwRow("ID") & " and ContractStatus = 1")
-        If rmRow IsNot Nothing Then
-            rentID = rmRow("ID")
-            Tables("RentManagement").Position = Tables("RentManagement").FindRow(rmRow)
-            Tables("customerInfo").Position = Tables("customerInfo").FindRow("ID = " & rmRow("customerID"))
-        End If
+        If rmRow IsNot Nothing Then rentID = rmRow("ID")
         Tables("房间管理_freeTable").Filter = "roomID = " & fwRow("ID") & " and rentID = " & rentID
 
         Dim btnRuzhu As Foxtable.WinForm.Button = e.Form.Controls("btn_fjRuzhu")

@@ -176,8 +176,9 @@ Public Module UserCode
     End Sub
 
     Public Sub DataColChanged(e As DataColEventArgs)
-        ' Only template rows (lfID = 0) push changes; an edit on a room's row stays local.
-        If e.DataRow("lfID") = 0 Then
+        ' Template rows (lfID = 0) push their changes to the rooms; of a room's row only the
+        ' IndSetting change goes on, to mark the template.
+        If e.DataRow("lfID") = 0 Or e.DataCol.Name = "IndSetting" Then
 
             Select Case e.DataCol.Name
 

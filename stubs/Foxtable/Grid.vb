@@ -109,8 +109,8 @@ Namespace Foxtable
                     Dim line = TryCast(entry, SubtotalLine)
                     For i = 0 To cols.Count - 1
                         If line Is Nothing Then
-                            Dim v = DataTable.GetValue(DirectCast(entry, System.Data.DataRow), cols(i).Name)
-                            vals(i) = If(cols(i).Base.DataType Is GetType(Boolean), v, Host.CellText(v))
+                            Dim v = DirectCast(entry, System.Data.DataRow)(cols(i).Name)
+                            vals(i) = If(cols(i).Base.DataType Is GetType(Boolean), DataTable.GetValue(DirectCast(entry, System.Data.DataRow), cols(i).Name), Host.CellText(v))
                         ElseIf line.Values.ContainsKey(cols(i).Name) Then
                             vals(i) = Host.CellText(line.Values(cols(i).Name))
                         ElseIf i = 0 Then
