@@ -367,11 +367,12 @@ Public Class ChargeTests
 
     ''' <summary>Opens 收费详情 for a slip chosen in 房间管理's slip list.</summary>
     Private Function OpenDetail(serial As String) As WinForm.Form
+        Forms("房间管理").Open()
         Dim slips = Tables("房间管理_freeTable")
         slips.Position = slips.FindRow("Serial = '" & serial & "'")
-        Dim d = Forms("收费详情")
-        d.Open()
-        Return d
+        Forms("房间管理").Controls("收费详情").PerformClick()
+        Forms("房间管理").Close()
+        Return Forms("收费详情")
     End Function
 
     ''' <summary>Sets the Formula (tiers or limit) of a building's template fee row; 007 spreads it to the rooms.</summary>

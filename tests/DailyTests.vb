@@ -63,6 +63,10 @@ Public Class DailyTests
                    Assert.True(Forms("日常管理").Opened)
                    Assert.Equal("未租", Forms("日常管理").Controls("fwFilter").Value)
                    Assert.Equal("共: 2 间", Forms("日常管理").Controls("LabCount").Text)
+                   top.Controls("财务中心").PerformClick()
+                   Assert.Equal("Waterfee", MainTable.Name)
+                   home.Controls("按年统计").PerformClick()
+                   Assert.Equal("按年统计", Forms("财务中心").Controls("TabControl1").SelectedPage.Text)
                End Sub)
     End Sub
 
@@ -288,6 +292,16 @@ Public Class DailyTests
                    menu.Items("文件柜").PerformClick()
                    Assert.True(Forms("文件柜").Opened)
                    Assert.EndsWith("102房", Forms("文件柜").Controls("Lab_路径").Text)
+                   menu.Items("订房管理").PerformClick()
+                   Assert.Equal("一号楼 102房", Forms("合同管理").Controls("fjTitle").Text)
+                   Assert.Equal("李四", Forms("合同管理").Controls("customerName").Value)
+                   menu.Items("费用设置").PerformClick()
+                   Assert.Equal(10, Tables("费用设置_Table1").Rows.Count)
+                   Assert.All(Tables("费用设置_Table1").Rows, Sub(r) Assert.Equal(Tables("fangwuTable").Current("ID"), r("roomID")))
+                   For Each item In {"收费记账", "退费记账", "标记备注"}
+                       menu.Items(item).PerformClick()
+                       Assert.True(Forms(item).Opened)
+                   Next
                    lvw.Position = 0
                    f.Controls("qdwz").PerformClick()
                    Assert.Equal("101房", Tables("fangwuTable").Current("fwName"))
@@ -313,7 +327,7 @@ Public Class DailyTests
     End Sub
 
     <Fact>
-    Public Sub W1_meter_reading_needs_a_metered_fee()
+    Public Sub W1_meter_reading_opens_only_with_a_metered_fee()
         Ui.Run(Sub()
                    Ui.OpenProject()
                    Dim b = Fixture.Building("一号楼", 1, 1)
@@ -322,6 +336,11 @@ Public Class DailyTests
                    Forms("首页欢迎").Controls("btn_水电抄表").PerformClick()
                    Assert.True(Ui.Said("您还没有设置水电表"))
                    Assert.False(Forms("日常管理").Opened)
+                   Fixture.Fee(b, 2, "水费", "用量计费", 3, "元/吨")
+                   MainTable = Tables("Waterfee")
+                   Forms("首页欢迎").Controls("btn_水电抄表").PerformClick()
+                   Assert.True(Forms("日常管理").Opened AndAlso Forms("水电抄表").Opened)
+                   Assert.Equal("fangwuTable", MainTable.Name)
                End Sub)
     End Sub
 

@@ -103,6 +103,13 @@ Namespace Foxtable
             Open(ProjectDir)
         End Sub
 
+        ''' <summary>The names of the project's forms.</summary>
+        Public Shared ReadOnly Property FormNames As List(Of String)
+            Get
+                Return Forms.Keys.ToList()
+            End Get
+        End Property
+
         ''' <summary>Counts a key or mouse action of the user, for the SystemIdle event.</summary>
         Public Shared Sub NoteInput()
             _lastInput = Environment.TickCount
