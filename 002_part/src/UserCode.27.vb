@@ -8,14 +8,7 @@ Partial Public Module UserCode
         ChargeTable.DataTable.DeleteFor("")
         ' 临时收费项目不按周期收取, 由临时收费窗口收取
         For Each cs As Foxtable.DataRow In DataTables("CostSetting").Select("roomID = " & room("ID") & " and selected = 1 and OKfree = 1 and chargeState = 1 and freeType <> '临时收费'", "sortID")
-            Dim r As Foxtable.Row = ChargeTable.AddNew()
-            r("select") = True
-            r("freeID") = cs("ID")
-            r("roomID") = cs("roomID")
-            r("freeName") = cs("freeName")
-            r("Price") = cs("Price")
-            r("Unit") = cs("Unit")
-            r("freeType") = cs("freeType")
+            Dim r As Foxtable.Row = AddChargeLine(ChargeTable, cs)
             r("chargeCycle") = cs("chargeCycle")
             Select Case cs("freeType")
                 Case "用量计费", "阶梯计费", "限额计费"
@@ -72,6 +65,19 @@ Partial Public Module UserCode
             ChargeTable.Filter = "select = 1"
         End If
     End Sub
+
+    '收费表中加一行选中的费用项目, 取费用设置的名称、单价、单位和类型
+    Private Function AddChargeLine(t As Foxtable.Table, cs As Foxtable.DataRow) As Foxtable.Row
+        Dim r As Foxtable.Row = t.AddNew()
+        r("select") = True
+        r("freeID") = cs("ID")
+        r("roomID") = cs("roomID")
+        r("freeName") = cs("freeName")
+        r("Price") = cs("Price")
+        r("Unit") = cs("Unit")
+        r("freeType") = cs("freeType")
+        Return r
+    End Function
 
     '收费管理 下一条: 欠费状态下转到下一个欠费房间, 重新计算收费
     Public Sub 收费管理_下一条_Click(ByVal e As Foxtable.ControlEventArgs)
@@ -151,14 +157,7 @@ Partial Public Module UserCode
         Dim Tmp_Table As Foxtable.Table = Tables("临时收费_ChTable")
         Tmp_Table.DataTable.DeleteFor("")
         For Each cs As Foxtable.DataRow In DataTables("CostSetting").Select("roomID = " & room("ID") & " and freeType = '临时收费' and selected = 1 and OKfree = 1", "sortID")
-            Dim r As Foxtable.Row = Tmp_Table.AddNew()
-            r("select") = True
-            r("freeID") = cs("ID")
-            r("roomID") = cs("roomID")
-            r("freeName") = cs("freeName")
-            r("Price") = cs("Price")
-            r("Unit") = cs("Unit")
-            r("freeType") = cs("freeType")
+            Dim r As Foxtable.Row = AddChargeLine(Tmp_Table, cs)
             r("shuliang") = 1
             r("xiaoji") = cs("Price")
         Next
