@@ -17,6 +17,8 @@ Public Module Ui
     Public Sub Run(body As Action)
         If _thread Is Nothing Then
             _thread = New Thread(Sub()
+                                     ' An exception in an event of a shown window (a paint, a timer) is kept instead of opening a dialog no one answers.
+                                     AddHandler SWF.Application.ThreadException, Sub(s, e) Messages.Add(e.Exception.ToString())
                                      For Each a In Work.GetConsumingEnumerable()
                                          a()
                                      Next
