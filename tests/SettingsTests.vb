@@ -17,6 +17,26 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub S2_per_floor_room_counts_come_from_the_floor_grid()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Dim f = Forms("新增楼房")
+                   f.Open()
+                   f.Controls("Txt_lfName").Value = "二号楼"
+                   f.Controls("Num_lcNum").Value = 2
+                   f.Controls("TabControl").SelectedIndex = 1
+                   Dim floors As WinForm.TableControl = f.Controls("Table1")
+                   Assert.Equal(2, floors.Table.Rows.Count)
+                   Assert.False(floors.EditCell(0, "楼层名称", "顶层"))
+                   Assert.True(floors.EditCell(0, "房间数量", 1))
+                   Assert.True(floors.EditCell(1, "房间数量", 2))
+                   f.Controls("btnAdd").PerformClick()
+                   Dim rooms = DataTables("fangwuTable").Select("levelType = '房间'", "ID")
+                   Assert.Equal({"101房", "201房", "202房"}, rooms.Select(Function(r) CStr(r("fwName"))).ToArray())
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub S1_tree_strip_adds_building_floor_and_room()
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()
