@@ -1,7 +1,5 @@
 ' Test helpers: every test runs its UI work on one STA thread, on a fresh copy of the project
 ' (definition files, no data); message boxes are answered by a WinForms timer, and their texts kept.
-Imports System.Threading
-Imports SWF = System.Windows.Forms
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

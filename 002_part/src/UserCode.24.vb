@@ -1,6 +1,3 @@
-Option Compare Text
-Imports Foxtable
-
 Partial Public Module UserCode
 
     '项目的SystemIdle事件: 空闲时间达到锁屏时间(毫秒, 0 为永不锁屏)后锁定系统

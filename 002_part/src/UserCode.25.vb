@@ -1,5 +1,3 @@
-Option Compare Text
-
 Partial Public Module UserCode
 
     '首页欢迎: 房态提醒按钮, 打开提醒窗口

@@ -1,6 +1,3 @@
-Option Compare Text
-Imports Foxtable
-
 Partial Public Module UserCode
 
     '审核进账查询: 所选楼房、年、月的收费单(Waterfee), 按状态筛选已进账/未进账
@@ -9,11 +6,11 @@ Partial Public Module UserCode
         Dim Comb_nf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_nf")
         Dim Comb_yf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_yf")
         Dim Comb_zt As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_zt")
-        Dim fwTable As DataTable = DataTables("fangwuTable")
-        Dim t As Table = Tables("财务中心_Table_shenhe")
+        Dim fwTable As Foxtable.DataTable = DataTables("fangwuTable")
+        Dim t As Foxtable.Table = Tables("财务中心_Table_shenhe")
         t.StopRedraw()
         t.DataTable.DeleteFor("")
-        Dim lf As DataRow = Comb_lf.SelectedItem
+        Dim lf As Foxtable.DataRow = Comb_lf.SelectedItem
         If lf IsNot Nothing Then
             Dim intyear As Integer = Comb_nf.Value
             Dim intmonth As Integer = Comb_yf.Value
@@ -26,17 +23,17 @@ Partial Public Module UserCode
                 Case "已进账"
                     filter = filter & " and Houston = 1"
             End Select
-            For Each dr As DataRow In DataTables("Waterfee").Select(filter, "payDate")
-                Dim r As Row = t.AddNew()
+            For Each dr As Foxtable.DataRow In DataTables("Waterfee").Select(filter, "payDate")
+                Dim r As Foxtable.Row = t.AddNew()
                 r("流水号") = dr("Serial")
-                Dim room As DataRow = fwTable.Find("ID = " & dr("roomID"))
+                Dim room As Foxtable.DataRow = fwTable.Find("ID = " & dr("roomID"))
                 If room IsNot Nothing Then
                     r("所在楼层") = fwTable.Find("ID = " & room("fuID"))("fwName")
                     r("房间名称") = room("fwName")
                 End If
-                Dim rent As DataRow = DataTables("RentManagement").Find("ID = " & dr("rentID"))
+                Dim rent As Foxtable.DataRow = DataTables("RentManagement").Find("ID = " & dr("rentID"))
                 If rent IsNot Nothing Then
-                    Dim customer As DataRow = DataTables("customerInfo").Find("ID = " & rent("customerID"))
+                    Dim customer As Foxtable.DataRow = DataTables("customerInfo").Find("ID = " & rent("customerID"))
                     If customer IsNot Nothing Then
                         r("当前住户") = customer("customerName")
                         r("联系电话") = customer("Tell")
@@ -70,7 +67,7 @@ Partial Public Module UserCode
 
     '审核明细 填数据: 审核列表当前收费单的信息和它的收费明细(ChargeDetails.Serial = 流水号)
     Public Sub 审核明细_填数据_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim cur As Row = Tables("财务中心_Table_shenhe").Current
+        Dim cur As Foxtable.Row = Tables("财务中心_Table_shenhe").Current
         Tables("审核明细_Table1").Filter = "Serial = '" & cur("流水号") & "'"
         e.Form.Controls("流水号").Text = cur("流水号")
         e.Form.Controls("房间名称").Text = cur("所在楼层") & " " & cur("房间名称")
@@ -89,7 +86,7 @@ Partial Public Module UserCode
     Public Sub btn_客户查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim Comb_khlf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_khlf")
         Dim Comb_khzt As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_khzt")
-        Dim fwTable As DataTable = DataTables("fangwuTable")
+        Dim fwTable As Foxtable.DataTable = DataTables("fangwuTable")
         Dim builder As New DataTableBuilder("统计")
         With builder
             .AddDef("fwName", GetType(String), "", "房屋名称")
@@ -101,10 +98,10 @@ Partial Public Module UserCode
             .AddDef("IDnumber", GetType(String), 18, "", "客户信息_身份证号码")
             .AddDef("IDaddress", GetType(String), 50, "", "客户信息_身份证地址")
         End With
-        Dim t As Table = Tables("财务中心_Table_客户信息")
+        Dim t As Foxtable.Table = Tables("财务中心_Table_客户信息")
         t.DataSource = builder.BuildDataSource
         t.SetColVisibleWidth("fwName|110|customerName|78|Sex|60|Tell|100|CheckInDate|110|Term|60|IDnumber|150|IDaddress|200")
-        Dim lf As DataRow = Comb_khlf.SelectedItem
+        Dim lf As Foxtable.DataRow = Comb_khlf.SelectedItem
         If lf IsNot Nothing Then
             Dim filter As String = ""
             Select Case Comb_khzt.Value
@@ -114,11 +111,11 @@ Partial Public Module UserCode
                     filter = " And ContractStatus = 0"
             End Select
             t.StopRedraw()
-            For Each room As DataRow In fwTable.Select("louID = " & lf("ID") & " and usingState = 1 and levelType = '房间'", "ID")
-                For Each rent As DataRow In DataTables("RentManagement").Select("roomID = " & room("ID") & filter, "CheckInDate")
+            For Each room As Foxtable.DataRow In fwTable.Select("louID = " & lf("ID") & " and usingState = 1 and levelType = '房间'", "ID")
+                For Each rent As Foxtable.DataRow In DataTables("RentManagement").Select("roomID = " & room("ID") & filter, "CheckInDate")
                     ' 租客是合同在 customerInfo 中的第一条子行
-                    Dim ffRows As List(Of DataRow) = rent.GetChildRows("customerInfo")
-                    Dim r As Row = t.AddNew()
+                    Dim ffRows As List(Of Foxtable.DataRow) = rent.GetChildRows("customerInfo")
+                    Dim r As Foxtable.Row = t.AddNew()
                     r("fwName") = room("fwName")
                     r("customerName") = ffRows(0)("customerName")
                     r("Sex") = ffRows(0)("sex")

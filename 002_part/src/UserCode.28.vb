@@ -1,6 +1,3 @@
-Option Compare Text
-Imports Foxtable
-
 Partial Public Module UserCode
 
     '费用设置窗口加载: 表格只显示当前房间的费用项目

@@ -1,6 +1,5 @@
 ' Stand-in for the Foxtable host: the table builders. Build() adds the result to the project as a
 ' temporary table reachable by its name; BuildDataSource() gives a table for a grid's DataSource.
-Imports SD = System.Data
 
 Namespace Foxtable
 

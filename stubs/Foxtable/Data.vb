@@ -1,8 +1,6 @@
 ' Stand-in for the Foxtable host: the data layer (DataTable, DataRow, DataCol) over System.Data.
 ' A project table loads from and saves to a System.Data XML file under the project's data folder;
 ' its data events reach the module UserCode of the part bound to it.
-Imports SD = System.Data
-Imports Microsoft.VisualBasic.CompilerServices
 
 Namespace Foxtable
 

@@ -1,5 +1,4 @@
 ' Stand-in for the Foxtable host: the event-argument types and enums that the project's handlers receive.
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

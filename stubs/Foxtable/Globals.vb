@@ -1,7 +1,6 @@
 ' Stand-in for the Foxtable host: the global names the project's code uses unqualified
 ' (Tables, DataTables, Forms, MainTable, ProjectPath, ...). Module members are promoted to the
 ' Foxtable namespace, so Tables(...), OO_00oOO.Tables(...) and Foxtable.Tables(...) all resolve.
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

@@ -1,9 +1,6 @@
 ' Stand-in for the Foxtable host: the grid that shows a Table in a DataGridView and raises the grid
 ' events (PrepareEdit, AfterEdit, Click, DoubleClick, DrawCell, KeyDown, MouseEnterCell/LeaveCell,
 ' BeforeShowContextMenu, BeforeDrawRow) into the part bound to the grid and the part of its table.
-Imports System.Reflection
-Imports System.Xml.Linq
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

@@ -1,10 +1,6 @@
 ' Stand-in for the Foxtable host: opens a project folder, reads the project's own definition files
 ' (project.xml, tables.xml, forms\*.xml), loads the data, builds the main window and the forms, and
 ' calls the project's handlers (methods of module UserCode in the part assemblies) when events fire.
-Imports System.Reflection
-Imports System.Xml.Linq
-Imports SD = System.Data
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

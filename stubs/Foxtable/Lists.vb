@@ -1,8 +1,5 @@
 ' Stand-in for the Foxtable host: tree, icon list, context menus, topic bar, chart and drop-down box
 ' controls on real System.Windows.Forms controls.
-Imports System.Reflection
-Imports System.Xml.Linq
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

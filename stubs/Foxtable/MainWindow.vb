@@ -1,7 +1,5 @@
 ' Stand-in for the Foxtable host: the main window, with the project's menu bar (project.xml
 ' <ribbon>, each button bound to a handler) and the grid of the main table.
-Imports System.Xml.Linq
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

@@ -2,7 +2,6 @@
 ' files, processes (the system opens files and links), project commands (update, exit, backup,
 ' open), the project's settings file, the licence server (always refuses), the crypto pair of
 ' EncryptText/DecryptText, and the printer (pages go to files under the project's print folder).
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 

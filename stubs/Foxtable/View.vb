@@ -1,6 +1,5 @@
 ' Stand-in for the Foxtable host: Table (a view of a DataTable with Filter, Sort, Position and Current,
 ' shown by a grid), Row and Col, subtotals and print settings.
-Imports SD = System.Data
 
 Namespace Foxtable
 

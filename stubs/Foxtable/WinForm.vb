@@ -1,8 +1,5 @@
 ' Stand-in for the Foxtable host: forms and their controls, built from the project's form files
 ' on real System.Windows.Forms controls. A control's events reach the handlers its form file binds.
-Imports System.Reflection
-Imports System.Xml.Linq
-Imports SWF = System.Windows.Forms
 
 Namespace Foxtable.WinForm
 
