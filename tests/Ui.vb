@@ -8,6 +8,7 @@ Public Module Ui
     Private _thread As Thread
     Private _timer As SWF.Timer
     Private ReadOnly Answers As New Queue(Of String)
+    Private _dir As String
     ''' <summary>The texts of the message boxes shown since the project was opened.</summary>
     Public ReadOnly Messages As New List(Of String)
 
@@ -39,9 +40,12 @@ Public Module Ui
         If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
-    ''' <summary>Opens a fresh copy of the project and returns its folder.</summary>
+    ''' <summary>Opens a fresh copy of the project (the previous test's copy is removed) and returns its folder.</summary>
     Public Function OpenProject() As String
+        Host.CloseProject()
+        If _dir IsNot Nothing Then IO.Directory.Delete(_dir, True)
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "rental-" & Guid.NewGuid().ToString("N"))
+        _dir = dir
         Dim src = AppDomain.CurrentDomain.BaseDirectory
         IO.Directory.CreateDirectory(IO.Path.Combine(dir, "forms"))
         IO.Directory.CreateDirectory(IO.Path.Combine(dir, "soure"))
