@@ -58,7 +58,7 @@ Public Class DefinitionTests
     End Sub
 
     Private ReadOnly WinFormEvents As String() = {"Click", "DoubleClick", "ValueChanged", "CheckedChanged", "SelectedIndexChanged", "SelectedPageChanged",
-        "TextChanged", "Enter", "Leave", "DropDown", "AfterSelect", "AfterTreeNodeEdit", "MouseDown", "ItemClick", "LinkClick", "DropDownClosed",
+        "DropDown", "AfterSelect", "AfterTreeNodeEdit", "MouseDown", "ItemClick", "LinkClick", "DropDownClosed",
         "Formatting", "RowMouseHover", "AfterLoad", "AfterOpen", "BeforeClose", "AfterClose", "SystemIdle", "BeforeGetImage"}
 
     ''' <summary>Handlers that serve several controls by e.Sender, or locate the room for its list too.</summary>

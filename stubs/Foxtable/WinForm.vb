@@ -6,7 +6,7 @@ Namespace Foxtable.WinForm
     Public Class Form
         Friend Shared ReadOnly EventNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
             "Click", "DoubleClick", "ValueChanged", "CheckedChanged", "SelectedIndexChanged", "SelectedPageChanged",
-            "TextChanged", "Enter", "Leave", "DropDown", "AfterSelect", "AfterTreeNodeEdit", "MouseDown", "ItemClick",
+            "DropDown", "AfterSelect", "AfterTreeNodeEdit", "MouseDown", "ItemClick",
             "LinkClick", "DropDownClosed", "Formatting", "RowMouseHover", "AfterLoad", "AfterOpen", "BeforeClose", "AfterClose",
             "BeforeGetImage"}
         Friend ReadOnly Def As XElement
@@ -241,11 +241,7 @@ Namespace Foxtable.WinForm
             If CStr(def.Attribute("enabled")) = "false" Then inner.Enabled = False
             AddHandler inner.Click, Sub() OnInnerClick()
             AddHandler inner.DoubleClick, Sub() Fire("DoubleClick")
-            AddHandler inner.Enter, Sub() Fire("Enter")
-            AddHandler inner.Leave, Sub()
-                                        CheckValue()
-                                        Fire("Leave")
-                                    End Sub
+            AddHandler inner.Leave, Sub() CheckValue()
             AddHandler inner.MouseDown, Sub(s, e) Host.NoteInput()
             AddHandler inner.KeyDown, Sub(s, e) Host.NoteInput()
         End Sub
@@ -1072,6 +1068,10 @@ Namespace Foxtable.WinForm
         Inherits Control
         Friend Sub New(form As Form, def As XElement)
             MyBase.New(form, def, New SWF.PictureBox With {.Width = 200, .Height = 150, .BorderStyle = SWF.BorderStyle.FixedSingle})
+        End Sub
+        Friend Overrides Sub Loaded()
+            MyBase.Loaded()
+            Raise("BeforeGetImage", New BeforeGetImageEventArgs())
         End Sub
         Public ReadOnly Property AddCommand As New ViewerCommand
         Public ReadOnly Property DeleteCommand As New ViewerCommand
