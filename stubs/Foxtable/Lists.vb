@@ -533,17 +533,22 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class TopicLinks
-        Implements IEnumerable(Of TopicLink)
-        Friend ReadOnly List As New List(Of TopicLink)
-        Default Public ReadOnly Property Item(name As String) As TopicLink
+    ''' <summary>A list that is also indexed by its items' names (the pages of a topic bar, the links of a page).</summary>
+    Public Class NamedList(Of T)
+        Implements IEnumerable(Of T)
+        Friend ReadOnly List As New List(Of T)
+        Private ReadOnly _nameOf As Func(Of T, String)
+        Friend Sub New(name As Func(Of T, String))
+            _nameOf = name
+        End Sub
+        Default Public ReadOnly Property Item(name As String) As T
             Get
-                Dim l = List.Find(Function(x) x.Name = name)
-                If l Is Nothing Then Throw New ArgumentException("没有链接 " & name)
-                Return l
+                Dim i = List.FindIndex(Function(x) _nameOf(x) = name)
+                If i < 0 Then Throw New ArgumentException("没有 " & name)
+                Return List(i)
             End Get
         End Property
-        Public Function GetEnumerator() As IEnumerator(Of TopicLink) Implements IEnumerable(Of TopicLink).GetEnumerator
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
             Return List.GetEnumerator()
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -554,31 +559,13 @@ Namespace Foxtable.WinForm
     Public Class TopicPage
         Public Property Name As String
         Public Property Text As String
-        Public ReadOnly Property Links As New TopicLinks
-    End Class
-
-    Public Class TopicPages
-        Implements IEnumerable(Of TopicPage)
-        Friend ReadOnly List As New List(Of TopicPage)
-        Default Public ReadOnly Property Item(name As String) As TopicPage
-            Get
-                Dim p = List.Find(Function(x) x.Name = name)
-                If p Is Nothing Then Throw New ArgumentException("没有页面 " & name)
-                Return p
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator(Of TopicPage) Implements IEnumerable(Of TopicPage).GetEnumerator
-            Return List.GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
+        Public ReadOnly Property Links As New NamedList(Of TopicLink)(Function(l) l.Name)
     End Class
 
     ''' <summary>Pages of links; LinkClick gets the clicked link.</summary>
     Public Class TopicBar
         Inherits Control
-        Public ReadOnly Property Pages As New TopicPages
+        Public ReadOnly Property Pages As New NamedList(Of TopicPage)(Function(p) p.Name)
         Friend Sub New(form As Form, def As XElement)
             MyBase.New(form, def, New SWF.FlowLayoutPanel With {.FlowDirection = SWF.FlowDirection.TopDown, .WrapContents = False, .AutoScroll = True, .Width = 220, .Height = 460})
             For Each p In def.Elements("Page")
