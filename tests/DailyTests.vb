@@ -1,41 +1,6 @@
 ' Daily board (日常管理), home dashboard (首页欢迎), reminders (提醒窗口) and the launchers.
 Public Class DailyTests
 
-    ''' <summary>A charge (or refund) slip of one line for the room's active contract, written as 收费记账's btn_收费 (A7ucfQ9jWnrDHOIYH) writes it.</summary>
-    Private Sub Charge(room As DataRow, freeName As String, amount As Double, day As Date, Optional booked As Boolean = False, Optional opType As String = "收费")
-        Dim rm = DataTables("RentManagement").Find("roomID = " & room("ID") & " and ContractStatus = 1")
-        Dim serial = Format(day, "yyyyMMdd") & DataTables("Waterfee").DataRows.Count
-        Dim w = DataTables("Waterfee").AddNew()
-        w("ID") = DataTables("Waterfee").DataRows.Count
-        w("louID") = room("louID")
-        w("roomID") = room("ID")
-        w("rentID") = rm("ID")
-        w("ChargeType") = opType
-        w("Receivable") = amount
-        w("paid") = amount
-        w("payDate") = day
-        w("payment") = "现金"
-        w("Serial") = serial
-        w("opType") = opType
-        w("PrintTimes") = "打印"
-        w("Houston") = booked
-        Dim d = DataTables("ChargeDetails").AddNew()
-        d("ID") = d("_Identify")
-        d("louID") = room("louID")
-        d("roomID") = room("ID")
-        d("rentID") = rm("ID")
-        d("Serial") = serial
-        d("freeName") = freeName
-        d("price") = amount
-        d("shuliang") = 1
-        d("xiaoji") = amount
-        d("addDate") = day
-        d("opType") = opType
-        d("Houston") = booked
-        DataTables("ChargeDetails").Save()
-        DataTables("Waterfee").Save()
-    End Sub
-
     Private Function Texts(lvw As WinForm.ListView) As String()
         Return Enumerable.Range(0, lvw.Rows.Count).Select(Function(i) lvw.Rows(i).Text).ToArray()
     End Function
@@ -77,13 +42,13 @@ Public Class DailyTests
                    Fixture.Building("一号楼", 1, 2)
                    Dim room = Fixture.Room("101房")
                    Fixture.CheckIn(room, "张三", Today.AddMonths(-1))
-                   Charge(room, "租金", 300, Today, True)
-                   Charge(room, "水费", 200, Today)
-                   Charge(room, "押金", -50, Today, True, "退费")
-                   Charge(room, "押金", -20, Today, False, "退费")
+                   Fixture.Slip(room, Today, True, "租金", 300)
+                   Fixture.Slip(room, Today, False, "水费", 200)
+                   Fixture.Slip(room, Today, True, "押金", -50)
+                   Fixture.Slip(room, Today, False, "押金", -20)
                    Dim jan1 = New Date(Today.Year, 1, 1)
-                   Charge(room, "租金", 1000, jan1, True)
-                   Charge(room, "租金", 5000, Today.AddYears(-1), True)
+                   Fixture.Slip(room, jan1, True, "租金", 1000)
+                   Fixture.Slip(room, Today.AddYears(-1), True, "租金", 5000)
                    Forms("首页欢迎").Open()
                    Dim bar As WinForm.TopicBar = Forms("首页欢迎").Controls("TopicBar1")
                    Dim day = bar.Pages("今日收费统计")
@@ -220,8 +185,8 @@ Public Class DailyTests
                    Assert.Equal(2, DataTables("CostSetting").Select("roomID = " & room("ID") & " and chargeState = 1").Count)
                    f.Controls("fwFilter").Value = "欠费"
                    Assert.Equal({"101房"}, Texts(f.Controls("fwLvw")))
-                   Charge(room, "租金", 800, Today, True)
-                   Charge(room, "押金", 1000, Today, True)
+                   Fixture.Slip(room, Today, True, "租金", 800)
+                   Fixture.Slip(room, Today, True, "押金", 1000)
                    f.Controls("Btn_状态检查").PerformClick()
                    Assert.False(room("chargeState"))
                    Assert.Empty(Texts(f.Controls("fwLvw")))
@@ -243,8 +208,8 @@ Public Class DailyTests
                        rooms(i)("reminderMode") = If(i < 2, "按自然月提醒", "按租赁月提醒")
                        rooms(i)("tiqianDay") = If(i = 3, 0, 40)
                        Fixture.CheckIn(rooms(i), "租客" & i, Today.AddYears(-2), 36)
-                       Charge(rooms(i), "租金", 800, paid(i), True)
-                       Charge(rooms(i), "押金", 1000, Today.AddYears(-2), True)
+                       Fixture.Slip(rooms(i), paid(i), True, "租金", 800)
+                       Fixture.Slip(rooms(i), Today.AddYears(-2), True, "押金", 1000)
                    Next
                    Forms("日常管理").Open()
                    Assert.Equal({True, False, True, False}, rooms.Select(Function(r) CBool(r("chargeState"))).ToArray())
@@ -263,8 +228,8 @@ Public Class DailyTests
                    Fixture.CheckIn(rooms(0), "甲", Today.AddDays(20).AddMonths(-12), 12)
                    Fixture.CheckIn(rooms(1), "乙", Today.AddMonths(-13), 12)
                    Fixture.CheckIn(rooms(2), "丙", Today, 12)
-                   Charge(rooms(0), "租金", 800, Today, False)
-                   Charge(rooms(1), "租金", 800, Today, True)
+                   Fixture.Slip(rooms(0), Today, False, "租金", 800)
+                   Fixture.Slip(rooms(1), Today, True, "租金", 800)
                    Forms("日常管理").Open()
                    Assert.Equal({True, True, False}, rooms.Select(Function(r) CBool(r("contractStatus"))).ToArray())
                    Assert.Equal({True, False, False}, rooms.Select(Function(r) CBool(r("IsHouston"))).ToArray())

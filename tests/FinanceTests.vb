@@ -10,39 +10,14 @@ Public Class FinanceTests
         Fixture.CheckIn(Fixture.Room("101房"), "张三", New Date(Y - 1, 5, 1))
         DataTables("customerInfo").Find("customerName = '张三'")("Tell") = "13800000001"
         DataTables("customerInfo").Save()
-        Return {Slip("101房", New Date(Y, 3, 5), False, "租金", 800, "水费", 30),
-                Slip("102房", New Date(Y, 3, 10), True, "租金", 900),
-                Slip("101房", New Date(Y, 3, 20), True, "押金", -500),
-                Slip("101房", New Date(Y, 4, 2), False, "租金", 800)}
+        Return {Fixture.Slip(Fixture.Room("101房"), New Date(Y, 3, 5), False, "租金", 800, "水费", 30),
+                Fixture.Slip(Fixture.Room("102房"), New Date(Y, 3, 10), True, "租金", 900),
+                Fixture.Slip(Fixture.Room("101房"), New Date(Y, 3, 20), True, "押金", -500),
+                Fixture.Slip(Fixture.Room("101房"), New Date(Y, 4, 2), False, "租金", 800)}
     End Function
 
     ' A slip (Waterfee) and its lines (ChargeDetails) as the charge (A7ucfQ9jWnrDHOIYH) and refund
     ' (A1ofpZf8g8IczZux2) handlers write them; negative amounts make a refund.
-    Private Function Slip(roomName As String, day As Date, booked As Boolean, ParamArray lines() As Object) As String
-        Dim room = Fixture.Room(roomName)
-        Dim rent = DataTables("RentManagement").Find("roomID = " & room("ID") & " and ContractStatus = 1")
-        Dim serial = Format(day.AddHours(9).AddSeconds(DataTables("Waterfee").DataRows.Count), "yyyyMMddHHmmss")
-        Dim op = If(CDbl(lines(1)) < 0, "退费", "收费")
-        Dim total As Double = 0
-        For i = 0 To lines.Length - 1 Step 2
-            Dim d = DataTables("ChargeDetails").AddNew()
-            Put(d, "ID", d("_Identify"), "louID", room("louID"), "roomID", room("ID"), "rentID", rent("ID"), "freeType", "固定收费", "Serial", serial,
-                "freeName", lines(i), "price", lines(i + 1), "shuliang", 1, "xiaoji", lines(i + 1), "addDate", day, "opType", op, "Houston", booked)
-            total += CDbl(lines(i + 1))
-        Next
-        Put(DataTables("Waterfee").AddNew(), "ID", DataTables("Waterfee").DataRows.Count, "louID", room("louID"), "roomID", room("ID"), "rentID", rent("ID"),
-            "ChargeType", op, "Receivable", total, "paid", total, "payDate", day, "payment", "现金", "Serial", serial, "opType", op, "PrintTimes", "打印", "Houston", booked)
-        DataTables("ChargeDetails").Save()
-        DataTables("Waterfee").Save()
-        Return serial
-    End Function
-
-    Private Sub Put(r As DataRow, ParamArray pairs() As Object)
-        For i = 0 To pairs.Length - 1 Step 2
-            r(CStr(pairs(i))) = pairs(i + 1)
-        Next
-    End Sub
-
     Private Function Finance() As WinForm.Form
         Forms("财务中心").Open()
         Return Forms("财务中心")

@@ -52,6 +52,31 @@ Public Module Fixture
         Current(room)
     End Sub
 
+    ''' <summary>A booked or unbooked slip for the room's active contract, written as the charge and refund handlers (A7ucfQ9jWnrDHOIYH, A1ofpZf8g8IczZux2) write Waterfee and ChargeDetails: lines are name, amount, name, amount, …; a negative first amount makes it a refund. Returns its Serial.</summary>
+    Public Function Slip(room As DataRow, day As Date, booked As Boolean, ParamArray lines() As Object) As String
+        Dim rent = DataTables("RentManagement").Find("roomID = " & room("ID") & " and ContractStatus = 1")
+        Dim serial = Format(day.AddHours(9).AddSeconds(DataTables("Waterfee").DataRows.Count), "yyyyMMddHHmmss")
+        Dim op = If(CDbl(lines(1)) < 0, "退费", "收费")
+        Dim total As Double = 0
+        For i = 0 To lines.Length - 1 Step 2
+            Dim d = DataTables("ChargeDetails").AddNew()
+            Put(d, "ID", d("_Identify"), "louID", room("louID"), "roomID", room("ID"), "rentID", rent("ID"), "freeType", "固定收费", "Serial", serial,
+                "freeName", lines(i), "price", lines(i + 1), "shuliang", 1, "xiaoji", lines(i + 1), "addDate", day, "opType", op, "Houston", booked)
+            total += CDbl(lines(i + 1))
+        Next
+        Put(DataTables("Waterfee").AddNew(), "ID", DataTables("Waterfee").DataRows.Count, "louID", room("louID"), "roomID", room("ID"), "rentID", rent("ID"),
+            "ChargeType", op, "Receivable", total, "paid", total, "payDate", day, "payment", "现金", "Serial", serial, "opType", op, "PrintTimes", "打印", "Houston", booked)
+        DataTables("ChargeDetails").Save()
+        DataTables("Waterfee").Save()
+        Return serial
+    End Function
+
+    Private Sub Put(r As DataRow, ParamArray pairs() As Object)
+        For i = 0 To pairs.Length - 1 Step 2
+            r(CStr(pairs(i))) = pairs(i + 1)
+        Next
+    End Sub
+
     ''' <summary>Makes the room the current row of fangwuTable.</summary>
     Public Sub Current(room As DataRow)
         Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(room)
