@@ -448,6 +448,19 @@ Namespace Foxtable.WinForm
             Fire("ValueChanged")
         End Sub
 
+        ''' <summary>Selects an item of a list by code, then raises SelectedIndexChanged and ValueChanged once.</summary>
+        Friend Sub SelectIndex(list As SWF.ListControl, value As Integer)
+            If value = list.SelectedIndex Then Return
+            Suppress += 1
+            Try
+                list.SelectedIndex = value
+            Finally
+                Suppress -= 1
+            End Try
+            Fire("SelectedIndexChanged")
+            CheckValue()
+        End Sub
+
         Protected Overridable Sub OnInnerClick()
             Host.NoteInput()
             Fire("Click")
@@ -690,15 +703,7 @@ Namespace Foxtable.WinForm
                 Return Combo.SelectedIndex
             End Get
             Set(value As Integer)
-                If value = Combo.SelectedIndex Then Return
-                Suppress += 1
-                Try
-                    Combo.SelectedIndex = value
-                Finally
-                    Suppress -= 1
-                End Try
-                Fire("SelectedIndexChanged")
-                CheckValue()
+                SelectIndex(Combo, value)
             End Set
         End Property
 
@@ -797,15 +802,7 @@ Namespace Foxtable.WinForm
                 Return List.SelectedIndex
             End Get
             Set(value As Integer)
-                If value = List.SelectedIndex Then Return
-                Suppress += 1
-                Try
-                    List.SelectedIndex = value
-                Finally
-                    Suppress -= 1
-                End Try
-                Fire("SelectedIndexChanged")
-                CheckValue()
+                SelectIndex(List, value)
             End Set
         End Property
 
