@@ -186,6 +186,9 @@ Public Class ChargeTests
                    Assert.Equal("120", CStr(DataTables("Waterfee").Find("Serial = '" & serial & "'")("paid")))
                    Dim l = DataTables("ChargeDetails").Find("Serial = '" & serial & "'")
                    Assert.Equal({"维修费", "120", "收费"}, {CStr(l("freeName")), CStr(l("xiaoji")), CStr(l("opType"))})
+                   ' The line belongs to the contract, so the board's status check sees the item paid.
+                   Forms("日常管理").Open()
+                   Assert.False(DataTables("CostSetting").Find("roomID = " & room("ID") & " and freeName = '维修费'")("chargeState"))
                End Sub)
     End Sub
 

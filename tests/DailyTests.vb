@@ -75,11 +75,14 @@ Public Class DailyTests
     <Fact>
     Public Sub H2_reminders_count_rooms_and_open_the_board()
         Ui.Run(Sub()
-                   Ui.OpenProject()
-                   Fixture.Building("一号楼", 1, 3)
+                   Dim dir = Ui.OpenProject()
+                   Fixture.Fee(Fixture.Building("一号楼", 1, 3), 1, "租金", "固定收费", 800, "元/月")
                    Fixture.CheckIn(Fixture.Room("101房"), "张三", Today)
                    Fixture.Room("102房")("flagState") = True
                    DataTables("fangwuTable").Save()
+                   ' The board's status check flags 101 in arrears; the flag outlives a restart.
+                   Forms("日常管理").Open()
+                   Host.Open(dir)
                    Forms("首页欢迎").Open()
                    Forms("首页欢迎").Controls("房态提醒").PerformClick()
                    Dim grid As WinForm.TableControl = Forms("提醒窗口").Controls("Table1")
@@ -88,6 +91,7 @@ Public Class DailyTests
                    Assert.Equal("2 间", counts("未租房屋"))
                    Assert.Equal("3 间", counts("全部房屋"))
                    Assert.Equal("1 间", counts("标记房屋"))
+                   Assert.Equal("1 间", counts("欠费房屋"))
                    grid.DoubleClickCell(4, "提醒项目")
                    Dim board = Forms("日常管理")
                    Assert.Equal({"未租", "图标"}, {board.Controls("fwFilter").Value, board.Controls("fwListStyle").Value})
@@ -135,7 +139,7 @@ Public Class DailyTests
                    f.Controls("btn_bgsx").PerformClick()
                    Dim t = Tables("日常管理_房屋情况表")
                    Assert.Equal(2, t.Rows.Count)
-                   Assert.Equal({"第1层", "102房", "李四", "6 个月", "800"}, {t.Rows(1)("lcName"), t.Rows(1)("fwName"), t.Rows(1)("customerName"), t.Rows(1)("Term"), CStr(t.Rows(1)("租金"))})
+                   Assert.Equal({"第1层", "102房", "李四", "6 个月", "800", "True"}, {t.Rows(1)("lcName"), t.Rows(1)("fwName"), t.Rows(1)("customerName"), t.Rows(1)("Term"), CStr(t.Rows(1)("租金")), CStr(t.Rows(1)("contractStatus"))})
                    Assert.Equal("", t.Rows(0)("customerName"))
                    Assert.Equal("共: 2 间", f.Controls("LabCount").Text)
                    f.Strips("房屋查询").Items("打印表格").PerformClick()
@@ -223,8 +227,11 @@ Public Class DailyTests
                    Dim dir = Ui.OpenProject()
                    Fixture.Building("一号楼", 1, 3)
                    Dim rooms = {"101房", "102房", "103房"}.Select(Function(n) Fixture.Room(n)).ToArray()
-                   ' 101 ends in 20 days with 30 days notice; 102 ended a month ago; 103 ends in a year.
+                   ' 101 ends in 20 days with 30 days notice; 102 ended a month ago; 103's ended contract
+                   ' was closed and the room let again for a year.
                    rooms(0)("tiqianDay") = 30
+                   Fixture.CheckIn(rooms(2), "丁", Today.AddMonths(-14), 12)
+                   DataTables("RentManagement").DataRows(0)("ContractStatus") = False
                    Fixture.CheckIn(rooms(0), "甲", Today.AddDays(20).AddMonths(-12), 12)
                    Fixture.CheckIn(rooms(1), "乙", Today.AddMonths(-13), 12)
                    Fixture.CheckIn(rooms(2), "丙", Today, 12)
@@ -241,6 +248,8 @@ Public Class DailyTests
         Ui.Run(Sub()
                    Ui.OpenProject()
                    Fixture.Building("一号楼", 1, 2)
+                   Fixture.CheckIn(Fixture.Room("102房"), "王五", Today.AddYears(-2))
+                   DataTables("RentManagement").DataRows(0)("ContractStatus") = False
                    Fixture.CheckIn(Fixture.Room("102房"), "李四", Today)
                    Dim f = Forms("日常管理")
                    f.Open()

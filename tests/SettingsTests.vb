@@ -57,6 +57,11 @@ Public Class SettingsTests
                    Forms("编辑楼房").Controls("确定").PerformClick()
                    Dim floor = DataTables("fangwuTable").Find("fwName = '1层'")
                    Assert.Equal({b("ID"), b("ID"), "楼层"}, {floor("fuID"), floor("louID"), floor("levelType")})
+                   ' A room begun and cancelled rejects the unsaved fee rows; the building's are saved.
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+                   menu.Items("新增房间").PerformClick()
+                   Forms("编辑房间").Controls("取消").PerformClick()
+                   Assert.Equal(10, DataTables("CostSetting").Select("lfID = 0 and roomID = " & b("ID")).Count)
                    tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
                    menu.Items("新增房间").PerformClick()
                    Forms("编辑房间").Controls("fwName").Value = "101"

@@ -203,6 +203,7 @@ Partial Module UserCode
                     dr_KF.Item("sortID") = i
                     dr_KF.Item("ID") = OO_00oOO.DataTables("CostSetting").DataRows.Count
                 Next
+                Table_CS.Save()
             Case "新增楼层" '添加楼层
                 ' Floor names only need to be unique under the selected building, whose node Name
                 ' holds its ID.

@@ -190,6 +190,7 @@ Partial Public Module UserCode
             rf("flagState") = roomRow("flagState")
             rf("rentalState") = roomRow("rentalState")
             rf("chargeState") = roomRow("chargeState")
+            rf("contractStatus") = roomRow("contractStatus")
             rf("remindDate") = roomRow("remindDate")
             rentRows = costSetTab.DataTable.Select("roomID = " & roomRow("ID") & " and OKfree = 1 ")
             '========= 缴费 ======================================

@@ -225,8 +225,8 @@ Partial Public Module UserCode
         tool &= dr("fwName") & vbCrLf
         If dr("rentalState") = True Then
             tool &= s & vbCrLf
-            ' The tenant is found through the first rent record for this room.
-            Dim RMTR As Foxtable.DataRow = DataTables("RentManagement").Find("roomID = " & dr("ID"))
+            ' The tenant is found through the room's active rent record.
+            Dim RMTR As Foxtable.DataRow = DataTables("RentManagement").Find("roomID = " & dr("ID") & " and ContractStatus = 1")
             Dim Csdr As Foxtable.Row
             ' This moves the customerInfo table's current row each time a tooltip is built, not
             ' just its lookup.

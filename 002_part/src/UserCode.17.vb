@@ -165,9 +165,9 @@ Partial Public Module UserCode
             ' Copies the new row's own _Identify value into ID.
             drow("ID") = drow("_Identify")
             drow("roomID") = trow("roomID")
-            ' Every row of one charge gets the same customer from the current RentManagement row,
+            ' Every row of one charge gets the same contract from the current RentManagement row,
             ' and the same Serial and payDate from the current Waterfee row.
-            drow("customerID") = Tables("RentManagement").Current("ID")
+            drow("rentID") = Tables("RentManagement").Current("ID")
             drow("freeType") = trow("freeType")
             drow("Serial") = Tab.Current("Serial")
             drow("freeName") = trow("freeName")

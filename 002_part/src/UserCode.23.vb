@@ -86,9 +86,9 @@ Partial Public Module UserCode
             Else
                 dr("IsHouston") = 0
             End If
-            ' This takes the first RentManagement row for the room, without a ContractStatus
-            ' filter. A room with no row keeps its old contractStatus.
-            r_rtm = DataTables("RentManagement").Find("roomID = " & dr("ID"))
+            ' This takes the room's active contract (ContractStatus = 1). A room without one keeps
+            ' its old contractStatus.
+            r_rtm = DataTables("RentManagement").Find("roomID = " & dr("ID") & " and ContractStatus = 1")
             If Not r_rtm Is Nothing Then
                 ' The contract ends at CheckInDate plus Term months. It is flagged once the end
                 ' minus tiqianDay is strictly before today.
@@ -109,6 +109,8 @@ Partial Public Module UserCode
             r_rtm = dt_nr.DataTable.Find("roomID = " & r("ID") & "and chargeState = 1")
             r("chargeState") = IIf(r_rtm Is Nothing, False, True)
         Next
+        DataTables("fangwuTable").Save()
+        DataTables("CostSetting").Save()
 
         Dim tc As WinForm.TabControl = e.Form.Controls("TabControl1")
         ' Clicking the tab's own filter button redraws it with the new flags. Other tab names do
