@@ -123,7 +123,7 @@ Namespace Foxtable
         Public Function BuildDataSource() As Object
             Dim t As New SD.DataTable(_name)
             Dim dt As New DataTable(t)
-            Dim rows = _source.Base.Select(Filter)
+            Dim rows = _source.Query(Filter, "")
             Dim hasYear = False
             For Each g In HGroups.Items
                 Dim isDate = _source.Base.Columns(g.Column).DataType Is GetType(Date)
@@ -200,7 +200,7 @@ Namespace Foxtable
                 t.Columns.Add(g.Caption, GetType(Double))
             Next
             Dim index As New Dictionary(Of String, SD.DataRow)
-            For Each r In _source.Base.Select(Filter)
+            For Each r In _source.Query(Filter, "")
                 Dim keys As New List(Of Object)
                 For Each g In Groups.Items
                     keys.Add(DataTable.GetValue(r, g.Column))

@@ -92,8 +92,16 @@ Namespace Foxtable
             Return Find(filter, sort, 0)
         End Function
 
-        Public Function Find(filter As String, sort As String, index As Integer) As DataRow
+        ''' <summary>The rows that match, in the sort's order, or else in the table's own row order.</summary>
+        Friend Function Query(filter As String, sort As String) As SD.DataRow()
             Dim rows = Base.Select(If(filter, ""), If(sort, ""))
+            If Not String.IsNullOrEmpty(sort) Then Return rows
+            Dim hits As New HashSet(Of SD.DataRow)(rows)
+            Return Base.Rows.Cast(Of SD.DataRow)().Where(Function(r) hits.Contains(r)).ToArray()
+        End Function
+
+        Public Function Find(filter As String, sort As String, index As Integer) As DataRow
+            Dim rows = Query(filter, sort)
             If index < 0 OrElse index >= rows.Length Then Return Nothing
             Return New DataRow(Me, rows(index))
         End Function
@@ -104,7 +112,7 @@ Namespace Foxtable
 
         Public Function [Select](filter As String, sort As String) As List(Of DataRow)
             Dim l As New List(Of DataRow)
-            For Each r In Base.Select(If(filter, ""), If(sort, ""))
+            For Each r In Query(filter, sort)
                 l.Add(New DataRow(Me, r))
             Next
             Return l
@@ -158,7 +166,7 @@ Namespace Foxtable
             Dim names = colNames.Split("|"c)
             Dim seen As New HashSet(Of String)
             Dim result As New List(Of String())
-            For Each r In Base.Select(If(filter, ""), If(sort, ""))
+            For Each r In Query(filter, sort)
                 Dim vals(names.Length - 1) As String
                 For i = 0 To names.Length - 1
                     vals(i) = CStr(GetValue(r, names(i)))

@@ -105,7 +105,7 @@ Namespace Foxtable
         Friend Sub Rebuild()
             Dim cur = If(_pos >= 0 AndAlso _pos < RowList.Count, RowList(_pos), Nothing)
             RowList.Clear()
-            RowList.AddRange(_dt.Base.Select(_filter, _sort))
+            RowList.AddRange(_dt.Query(_filter, _sort))
             Lines.Clear()
             Dim i = If(cur Is Nothing, -1, RowList.IndexOf(cur))
             SetPos(If(i >= 0, i, If(RowList.Count > 0, 0, -1)), True)

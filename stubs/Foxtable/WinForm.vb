@@ -660,6 +660,13 @@ Namespace Foxtable.WinForm
             End Get
             Set(value As String)
                 SetItems(Split(value), Nothing)
+                ' A new list drops a shown text that it lacks; the next pick is then a change.
+                If Combo.SelectedIndex < 0 AndAlso Combo.Text <> "" Then
+                    Suppress += 1
+                    Combo.Text = ""
+                    Suppress -= 1
+                    LastValue = Value
+                End If
             End Set
         End Property
 
