@@ -25,6 +25,8 @@ Public Class FeeSettingsTests
     Public Sub S4_fee_item_confirmed_spreads_and_ctrl_double_click_resets()
         Ui.Run(Sub()
                    Ui.OpenProject()
+                   ' As in the first steps: 基础设置 is open before the building is made.
+                   Forms("基础设置").Open()
                    Dim b = Fixture.Building("一号楼", 1, 2)
                    Dim g = FeeGrid()
                    Assert.Equal("当前设置的是: 【一号楼 】 所有房间的费用项目", Forms("基础设置").Controls("Lab_房间标题").Text)
@@ -165,6 +167,7 @@ Public Class FeeSettingsTests
                    Assert.Equal({"一号楼"}, g.Table.Rows.Select(Function(r) CStr(r("fwName"))).ToArray())
                    Assert.False(g.EditCell(0, "fwName", "二号楼"))
                    Assert.True(g.EditCell(0, "fwArea", 35))
+                   Assert.False(DirectCast(f.Controls("TxTable"), WinForm.TableControl).EditCell(0, "fwName", "二号楼"))
                    Assert.Equal(35.0, Fixture.Room("101房")("fwArea"))
                    Assert.Equal(0.0, Fixture.Room("102房")("fwArea"))
                    f.Controls("CombPigai").Value = "房间名字"

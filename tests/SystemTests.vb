@@ -81,6 +81,9 @@ Public Class SystemTests
                    Dim f = Forms("锁屏管理")
                    Assert.Equal("永不锁屏", f.Controls("ComboBox1").Value)
                    Assert.Equal(1, Tables("用户行为记录").Rows.Count)
+                   Dim grid As WinForm.TableControl = f.Controls("用户行为记录")
+                   Assert.False(grid.EditCell(0, "行为名称", "密码"))
+                   Assert.True(grid.EditCell(0, "行为属性", "abc"))
                    f.Controls("ComboBox1").Value = "3 分钟"
                    f.Controls("OK").PerformClick()
                    Assert.True(Ui.Said("设置成功"))

@@ -13,6 +13,7 @@ Namespace Foxtable
         Friend ReadOnly Views As New List(Of Table)
         Friend ReadOnly ComboLists As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Friend ReadOnly Captions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Friend ReadOnly ReadOnlyCols As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Public Property AllowInitialize As Boolean
 
         Friend Sub New(base As SD.DataTable)

@@ -24,6 +24,9 @@ Namespace Foxtable
             AllowUserToAddRows = False
             AllowUserToDeleteRows = False
             RowHeadersWidth = 24
+            ' The current cell keeps dark text on a light mark, readable over the handlers' fills.
+            DefaultCellStyle.SelectionBackColor = System.Drawing.Color.LightSteelBlue
+            DefaultCellStyle.SelectionForeColor = System.Drawing.Color.Black
             Width = 860
             Height = 300
         End Sub
@@ -150,7 +153,7 @@ Namespace Foxtable
         End Function
 
         Friend Function CanEdit(row As Integer, col As String) As Boolean
-            If Not View.AllowEdit Then Return False
+            If Not View.AllowEdit OrElse View.DataTable.ReadOnlyCols.Contains(col) Then Return False
             Dim a = Args(row, col)
             Host.RaiseGrid(View, "PrepareEdit", a)
             Return Not a.Cancel

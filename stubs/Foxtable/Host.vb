@@ -128,6 +128,7 @@ Namespace Foxtable
                     If c.Attribute("default") IsNot Nothing Then col.DefaultValue = DataTable.ToStore(CStr(c.Attribute("default")), col.DataType)
                     If c.Attribute("comboList") IsNot Nothing Then dt.ComboLists(col.ColumnName) = CStr(c.Attribute("comboList"))
                     If c.Attribute("caption") IsNot Nothing Then dt.Captions(col.ColumnName) = CStr(c.Attribute("caption"))
+                    If CStr(c.Attribute("readonly")) = "true" Then dt.ReadOnlyCols.Add(col.ColumnName)
                 Next
                 base.Columns.Add(DataTable.IdentifyCol, GetType(Integer))
                 _dataSet.Tables.Add(base)

@@ -710,6 +710,7 @@ Namespace Foxtable.WinForm
                 Return Combo.SelectedIndex
             End Get
             Set(value As Integer)
+                LoadSource()
                 SelectIndex(Combo, value)
             End Set
         End Property
