@@ -11,6 +11,9 @@ Public Class ChargeTests
                    Dim f = OpenCharge(room)
                    Assert.Equal({800.0, 1000, 36}, Amounts("租金", "押金", "水费"))
                    Assert.Equal(12.0, CDbl(Line("水费")("shuliang")))
+                   ' The preview prints the grids' rows.
+                   f.Controls("预览").PerformClick()
+                   Assert.Contains("水费" & vbTab, IO.File.ReadAllText(Printer.LastFile))
                    Dim total As WinForm.TableControl = f.Controls("sfzongjiTab")
                    Assert.Equal("1836 1836", total.Table.Current("Receivable") & " " & total.Table.Current("paid"))
                    Dim serial = CStr(total.Table.Current("Serial"))
@@ -174,16 +177,21 @@ Public Class ChargeTests
                    f.Controls("临时收费").PerformClick()
                    t.Controls("TabControl1").SelectedIndex = 1
                    Assert.Equal(120.0, CDbl(Tables("临时收费_ChTable").Rows(0)("xiaoji")))
-                   Dim slip = Tables("临时收费_waterTab")
+                   Dim slipGrid As WinForm.TableControl = t.Controls("waterTab")
+                   Dim slip = slipGrid.Table
                    Assert.Equal(1, slip.Rows.Count)
                    Assert.Equal(120.0, CDbl(slip.Rows(0)("Receivable")))
+                   ' The user says how, when and how much was paid; the rest of the slip is locked.
+                   Assert.False(slipGrid.EditCell(0, "Receivable", 1))
+                   Assert.True(slipGrid.EditCell(0, "payment", "微信"))
+                   Assert.True(slipGrid.EditCell(0, "paid", 100))
                    Dim serial = CStr(slip.Rows(0)("Serial"))
                    t.Controls("确定收费").PerformClick()
                    Assert.True(Ui.Said("收费成功"))
                    Assert.False(t.Opened)
                    Host.Open(dir)
                    Assert.Equal(1, DataTables("Waterfee").DataRows.Count)
-                   Assert.Equal("120", CStr(DataTables("Waterfee").Find("Serial = '" & serial & "'")("paid")))
+                   Assert.Equal({"100", "微信"}, {CStr(DataTables("Waterfee").Find("Serial = '" & serial & "'")("paid")), DataTables("Waterfee").Find("Serial = '" & serial & "'")("payment")})
                    Dim l = DataTables("ChargeDetails").Find("Serial = '" & serial & "'")
                    Assert.Equal({"维修费", "120", "收费"}, {CStr(l("freeName")), CStr(l("xiaoji")), CStr(l("opType"))})
                    ' The line belongs to the contract, so the board's status check sees the item paid.

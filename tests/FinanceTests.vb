@@ -164,6 +164,8 @@ Public Class FinanceTests
                    Assert.Equal(New Object() {"3月", 900.0, 500.0, 400.0}, {march("日期"), march("收入"), march("支出"), march("利润")})
                    Dim chart As WinForm.Chart = f.Controls("Chart1")
                    Assert.Equal({"收入", "支出", "利润"}, Enumerable.Range(0, 3).Select(Function(i) chart.SeriesList(i).Text).ToArray())
+                   ' Each bar shows its value where the label asks for it ({#YVAL}).
+                   Assert.Contains("收入  1月: 0  2月: 0  3月: 900  4月: 0", chart.Text)
                    f.Controls("饼图").PerformClick()
                    Assert.Equal(ChartTypeEnum.Pie, chart.ChartType)
                    Assert.Equal({"租金(900)", "押金(-500)"}, Enumerable.Range(0, chart.SeriesList.Count).Select(Function(i) chart.SeriesList(i).Text).ToArray())
@@ -331,6 +333,9 @@ Public Class FinanceTests
                        Assert.Equal("Accept.ico", bar.Pages("财务中心").Links(names(i)).ImageFile)
                    Next
                    Assert.Equal({"Accept.ico", "ProtectTables.ico", "1601.ico"}, names.Take(3).Select(Function(n) bar.Pages("财务中心").Links(n).ImageFile).ToArray())
+                   ' The side menu is the only way to a page: the pages show no headers to click.
+                   Dim tabs = DirectCast(f.BaseForm.Controls.Find("TabControl1", True)(0), SWF.TabControl)
+                   Assert.True(tabs.GetTabRect(2).Height <= 1)
                End Sub)
     End Sub
 

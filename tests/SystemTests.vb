@@ -50,6 +50,7 @@ Public Class SystemTests
     Public Sub X1_idle_time_locks_and_the_password_unlocks()
         Ui.Run(Sub()
                    Ui.OpenProject()
+                   Forms("首页欢迎").Open()
                    DataTables("用户行为记录").Find("行为名称 = '锁屏时间'")("行为属性") = "300"
                    Dim lock = Forms("锁屏")
                    Dim until = Environment.TickCount + 5000
@@ -59,6 +60,8 @@ Public Class SystemTests
                    Assert.True(lock.Opened)
                    Assert.False(Forms("Top").Opened)
                    Assert.False(ConfigBar.Enabled)
+                   ' Only 锁屏 takes the user's clicks while locked.
+                   Assert.False(Forms("首页欢迎").BaseForm.Enabled OrElse Host.Window.Enabled)
                    lock.Controls("TextBox1").Text = "123"
                    lock.Controls("解锁").PerformClick()
                    Assert.True(Ui.Said("密码错误"))
@@ -68,6 +71,7 @@ Public Class SystemTests
                    lock.Controls("解锁").PerformClick()
                    Assert.False(lock.Opened)
                    Assert.True(Forms("Top").Opened AndAlso Forms("日常管理").Opened AndAlso ConfigBar.Enabled)
+                   Assert.True(Forms("首页欢迎").BaseForm.Enabled AndAlso Host.Window.Enabled)
                End Sub)
     End Sub
 

@@ -145,7 +145,6 @@ Partial Public Module UserCode
         sfdan("rentID") = Tables("RentManagement").Current("ID")
         sfdan("ChargeType") = "收费"
         sfdan("payDate") = Date.Today
-        sfdan("payment") = "现金"
         sfdan("Serial") = Format(Now, "yyyyMMddHHmmss")
         sfdan("opType") = "收费"
         sfdan("PrintTimes") = "打印"

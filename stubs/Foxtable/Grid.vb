@@ -383,7 +383,7 @@ Namespace Foxtable.WinForm
         End Sub
 
         Friend Overrides Function PrintText() As String
-            Return View.Name
+            Return Printer.Rows(View).TrimEnd()
         End Function
     End Class
 

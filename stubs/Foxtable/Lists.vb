@@ -624,6 +624,17 @@ Namespace Foxtable.WinForm
         Public Property Length As Integer
         Public ReadOnly Property X As New ChartData
         Public ReadOnly Property Y As ChartValues
+
+        ''' <summary>Each point as the chart shows it: its X value, then its label with {#YVAL} standing for its value.</summary>
+        Friend Function Points() As List(Of String)
+            Dim src = If(Chart.DataSource Is Nothing OrElse Y.DataField Is Nothing, Nothing, Host.FindTable(Chart.DataSource))
+            Dim l As New List(Of String)
+            For i = 0 To If(src Is Nothing, Length, src.Rows.Count) - 1
+                Dim label = If(DataLabelText, "").Replace("{#YVAL}", Host.CellText(Y(i)))
+                l.Add(If(src Is Nothing OrElse X.DataField Is Nothing, label, Host.CellText(src.Rows(i)(X.DataField)) & ": " & label))
+            Next
+            Return l
+        End Function
     End Class
 
     Public Class SeriesList
@@ -654,7 +665,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    ''' <summary>A chart stand-in (a renderer is not rebuilt): it keeps the series and lists them as text.</summary>
+    ''' <summary>A chart stand-in (a renderer is not rebuilt): it keeps the series and lists them as text, point by point.</summary>
     Public Class Chart
         Inherits Control
         Public Property ChartType As ChartTypeEnum
@@ -669,15 +680,22 @@ Namespace Foxtable.WinForm
         Friend Sub New(form As Form, def As XElement)
             MyBase.New(form, def, New SWF.Panel With {.Width = 640, .Height = 420, .BorderStyle = SWF.BorderStyle.FixedSingle})
             SeriesList = New SeriesList(Me)
-            AddHandler Inner.Paint, Sub(s, e)
-                                        Dim y = 4
-                                        e.Graphics.DrawString(HeaderText, SWF.Control.DefaultFont, System.Drawing.Brushes.Black, 4, y)
-                                        For Each sr In SeriesList.List
-                                            y += 18
-                                            e.Graphics.DrawString(sr.Text & "  " & sr.DataLabelText, SWF.Control.DefaultFont, System.Drawing.Brushes.Black, 12, y)
-                                        Next
-                                    End Sub
+            AddHandler Inner.Paint, Sub(s, e) e.Graphics.DrawString(Text, SWF.Control.DefaultFont, System.Drawing.Brushes.Black, New System.Drawing.RectangleF(4, 4, Inner.Width - 8, Inner.Height - 8))
         End Sub
+
+        ''' <summary>What the chart shows: its header, then a line per series with its points.</summary>
+        Public Overrides Property Text As String
+            Get
+                Dim s As New System.Text.StringBuilder(HeaderText)
+                For Each sr In SeriesList.List
+                    s.AppendLine().Append(sr.Text).Append("  ").Append(String.Join("  ", sr.Points()))
+                Next
+                Return s.ToString()
+            End Get
+            Set(value As String)
+                HeaderText = value
+            End Set
+        End Property
     End Class
 
     ''' <summary>A box whose drop-down is another form (form="…"); that form's DropDownClosed tells whether a pick was made.</summary>

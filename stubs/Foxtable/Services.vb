@@ -207,6 +207,14 @@ Namespace Foxtable
             Dim s As New System.Text.StringBuilder()
             s.AppendLine(p.Title)
             s.AppendLine(p.SubTitle)
+            s.Append(Rows(t))
+            s.AppendLine(If(p.PageFooter, "").Replace("[PageNo]", "1").Replace("[PageCount]", "1"))
+            Output(t.Name, s.ToString(), preview)
+        End Sub
+
+        ''' <summary>A grid's column captions and its rows and subtotal lines, a line each.</summary>
+        Friend Function Rows(t As Table) As String
+            Dim s As New System.Text.StringBuilder()
             Dim cols = t.ShownCols()
             s.AppendLine(String.Join(vbTab, cols.ConvertAll(Function(c) c.Caption)))
             For Each item In t.DisplayItems()
@@ -223,9 +231,8 @@ Namespace Foxtable
                 Next
                 s.AppendLine(String.Join(vbTab, vals))
             Next
-            s.AppendLine(If(p.PageFooter, "").Replace("[PageNo]", "1").Replace("[PageCount]", "1"))
-            Output(t.Name, s.ToString(), preview)
-        End Sub
+            Return s.ToString()
+        End Function
 
         Friend Sub Output(name As String, body As String, preview As Boolean)
             Dim dir = Host.ProjectDir & "print"

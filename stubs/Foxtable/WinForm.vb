@@ -18,6 +18,7 @@ Namespace Foxtable.WinForm
         Private _opened As Boolean
         Private _closing As Boolean
         Private _text As String
+        Private _blocked As List(Of SWF.Form)
 
         Friend Sub New(def As XElement)
             Me.Def = def
@@ -169,6 +170,11 @@ Namespace Foxtable.WinForm
             Raise("AfterLoad", New FormEventArgs(Me))
             If Not _opened Then Return
             Window.Show()
+            ' modal="true": while it is open, every other window is disabled.
+            If CStr(Def.Attribute("modal")) = "true" Then
+                _blocked = SWF.Application.OpenForms.Cast(Of SWF.Form)().Where(Function(w) w IsNot Window AndAlso w.Enabled).ToList()
+                _blocked.ForEach(Sub(w) w.Enabled = False)
+            End If
             Raise("AfterOpen", New FormEventArgs(Me))
         End Sub
 
@@ -181,6 +187,8 @@ Namespace Foxtable.WinForm
             Try
                 _opened = False
                 Window.Hide()
+                If _blocked IsNot Nothing Then _blocked.ForEach(Sub(w) If Not w.IsDisposed Then w.Enabled = True)
+                _blocked = Nothing
                 Raise("AfterClose", New FormEventArgs(Me))
                 If DropDownBox IsNot Nothing Then DropDownBox.DropDownForm = Nothing
                 DropDownBox = Nothing
@@ -1004,6 +1012,12 @@ Namespace Foxtable.WinForm
         Inherits Control
         Friend Sub New(form As Form, def As XElement)
             MyBase.New(form, def, New SWF.TabControl With {.Width = 860, .Height = 480})
+            ' headers="false": another control (a side menu) picks the page; the tabs show no headers.
+            If CStr(def.Attribute("headers")) = "false" Then
+                Tabs.Appearance = SWF.TabAppearance.FlatButtons
+                Tabs.SizeMode = SWF.TabSizeMode.Fixed
+                Tabs.ItemSize = New System.Drawing.Size(0, 1)
+            End If
             For Each p In def.Elements("Page")
                 Dim page As New SWF.TabPage(CStr(p.Attribute("text"))) With {.Name = CStr(p.Attribute("text"))}
                 Dim flow = Form.NewFlow()
