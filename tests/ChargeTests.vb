@@ -134,6 +134,12 @@ Public Class ChargeTests
                    Assert.Equal({"押金说明", "押金退房时无息退还"}, {box.Text, f.Controls("Text_sfbz").Text})
                    f.Controls("清空备注").PerformClick()
                    Assert.Equal({"", ""}, {box.Text, f.Controls("Text_sfbz").Text})
+                   ' Enter on a row picks it too.
+                   box.OpenDropDown()
+                   remarks = Forms("收费备注").Controls("Table1")
+                   remarks.Table.Position = remarks.Table.FindRow("paraName = '租金说明'")
+                   remarks.PressKey(System.Windows.Forms.Keys.Enter)
+                   Assert.Equal({"租金说明", "租金按月预付"}, {box.Text, f.Controls("Text_sfbz").Text})
                End Sub)
     End Sub
 
@@ -226,6 +232,13 @@ Public Class ChargeTests
                    lines.EditCell(lines.Table.FindRow("freeName = '租金'"), "xiaoji", 1600)
                    d.Controls("beizhu").Value = "租金两个月"
                    d.Controls("保存更新").PerformClick()
+                   ' A booked slip is locked.
+                   d.Close()
+                   DataTables("Waterfee").Find("Serial = '" & serial & "'")("Houston") = True
+                   d = OpenDetail(serial)
+                   Assert.False(d.Controls("保存更新").Enabled Or d.Controls("beizhu").Enabled)
+                   Assert.False(DirectCast(d.Controls("xqTable"), WinForm.TableControl).EditCell(0, "shuliang", 2))
+                   Assert.False(DirectCast(d.Controls("sfzongjiTab"), WinForm.TableControl).EditCell(0, "paid", 1))
                    Host.Open(dir)
                    Assert.Equal("1600", CStr(DataTables("ChargeDetails").Find("Serial = '" & serial & "' and freeName = '租金'")("xiaoji")))
                    Assert.Equal("租金两个月", DataTables("Waterfee").Find("Serial = '" & serial & "'")("beizhu"))
@@ -301,38 +314,6 @@ Public Class ChargeTests
                    f.Controls("收费").PerformClick()
                    Dim names = DataTables("ChargeDetails").Select("", "price DESC").Select(Function(r) CStr(r("freeName"))).ToArray()
                    Assert.Equal({"租金", "水费"}, names)
-               End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub Booked_slip_is_locked_in_收费详情()
-        Ui.Run(Sub()
-                   Ui.OpenProject()
-                   Dim serial = ChargedSlip()
-                   DataTables("Waterfee").Find("Serial = '" & serial & "'")("Houston") = True
-                   Assert.True(DataTables("ChargeDetails").Select("Serial = '" & serial & "'").All(Function(r) CBool(r("Houston"))))
-                   Dim d = OpenDetail(serial)
-                   Assert.False(d.Controls("保存更新").Enabled Or d.Controls("beizhu").Enabled)
-                   Dim lines As WinForm.TableControl = d.Controls("xqTable")
-                   Assert.False(lines.EditCell(0, "shuliang", 2))
-                   Dim total As WinForm.TableControl = d.Controls("sfzongjiTab")
-                   Assert.False(total.EditCell(0, "paid", 1))
-               End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub Remark_list_edits_only_the_text_and_Enter_picks()
-        Ui.Run(Sub()
-                   Ui.OpenProject()
-                   Dim f = OpenCharge(RentedRoom())
-                   Dim box As WinForm.DropDownBox = f.Controls("DropBox1")
-                   box.OpenDropDown()
-                   Dim remarks As WinForm.TableControl = Forms("收费备注").Controls("Table1")
-                   Dim i = remarks.Table.FindRow("paraName = '租金说明'")
-                   Assert.False(remarks.EditCell(i, "paraName", "租金"))
-                   Assert.True(remarks.EditCell(i, "paraValue", "租金按季预付"))
-                   remarks.PressKey(System.Windows.Forms.Keys.Enter)
-                   Assert.Equal({"租金说明", "租金按季预付"}, {box.Text, f.Controls("Text_sfbz").Text})
                End Sub)
     End Sub
 

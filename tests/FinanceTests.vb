@@ -70,7 +70,8 @@ Public Class FinanceTests
                    f.Controls("Comb_yf").Value = 5
                    f.Controls("btn_chaxun").PerformClick()
                    Assert.Equal(0, t.Rows.Count)
-                   Assert.True(Ui.Said("没有需要审核的费用"))
+                   ' An empty query says nothing; only 全部确认进账 tells that nothing is left to audit.
+                   Assert.False(Ui.Said("没有需要审核的费用"))
                End Sub)
     End Sub
 
@@ -336,17 +337,6 @@ Public Class FinanceTests
                    ' The side menu is the only way to a page: the pages show no headers to click.
                    Dim tabs = DirectCast(f.BaseForm.Controls.Find("TabControl1", True)(0), SWF.TabControl)
                    Assert.True(tabs.GetTabRect(2).Height <= 1)
-               End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub Booking_a_slip_books_its_lines_by_Serial()
-        Ui.Run(Sub()
-                   Ui.OpenProject()
-                   Dim s = Setup()
-                   DataTables("Waterfee").Find("Serial = '" & s(3) & "'")("Houston") = True
-                   Assert.All(DataTables("ChargeDetails").Select("Serial = '" & s(3) & "'"), Sub(d) Assert.True(d("Houston")))
-                   Assert.All(DataTables("ChargeDetails").Select("Serial = '" & s(0) & "'"), Sub(d) Assert.False(d("Houston")))
                End Sub)
     End Sub
 

@@ -50,9 +50,6 @@ Partial Public Module UserCode
             Next
         End If
         t.ResumeRedraw()
-        If t.Rows.Count = 0 Then
-            MessageBox.Show("没有需要审核的费用", "提示")
-        End If
     End Sub
 
     '财务中心 审核进账页的填数据: 打开审核明细显示当前收费单, 已打开时重新填充

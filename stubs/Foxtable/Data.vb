@@ -39,16 +39,6 @@ Namespace Foxtable
             End Get
         End Property
 
-        Public ReadOnly Property DataCols As List(Of DataCol)
-            Get
-                Dim l As New List(Of DataCol)
-                For Each c As SD.DataColumn In Base.Columns
-                    If c.ColumnName <> IdentifyCol Then l.Add(New DataCol(c))
-                Next
-                Return l
-            End Get
-        End Property
-
         ' ---- values: nulls read as the column type's empty value, as the code compares them ----
         Friend Shared Function GetValue(r As SD.DataRow, name As String) As Object
             Dim c = r.Table.Columns(name)
@@ -366,11 +356,6 @@ Namespace Foxtable
                 Return Base.ColumnName
             End Get
         End Property
-        Public ReadOnly Property DataType As Type
-            Get
-                Return Base.DataType
-            End Get
-        End Property
     End Class
 
     Public Class DataRow
@@ -391,27 +376,12 @@ Namespace Foxtable
             End Set
         End Property
 
-        Public ReadOnly Property DataTable As DataTable
-            Get
-                Return Table
-            End Get
-        End Property
-
         Public Function IsNull(name As String) As Boolean
             Return IsDBNull(Base(name))
         End Function
 
         Public Sub Save()
             Table.SaveRow(Base)
-        End Sub
-
-        Public Sub Delete()
-            Base.Delete()
-        End Sub
-
-        Public Sub Reject()
-            Base.RejectChanges()
-            Table.RefreshViews()
         End Sub
 
         ''' <summary>The rows of the related table, through the relation declared in the project's tables.</summary>

@@ -10,17 +10,12 @@ Namespace Foxtable
     End Enum
 
     Public Enum TextAlignEnum
-        General = 0
-        Left = 1
         Center = 2
-        Right = 3
         MiddleCenter = 4
     End Enum
 
     Public Enum AggregateEnum
         Sum
-        Count
-        Average
     End Enum
 
     Public Enum DateGroupEnum
@@ -33,14 +28,11 @@ Namespace Foxtable
     Public Enum ChartTypeEnum
         Bar
         Pie
-        Line
     End Enum
 
     Public Enum CompassEnum
-        North
         East
         South
-        West
     End Enum
 
     ''' <summary>Arguments of every form control event; Sender is the control that raised it.</summary>
@@ -227,7 +219,6 @@ Namespace Foxtable
         Inherits EventArgs
         Public Property Table As Table
         Public Property KeyCode As SWF.Keys
-        Public Property Cancel As Boolean
         Public Sub New(table As Table, key As SWF.Keys)
             Me.Table = table
             KeyCode = key

@@ -297,8 +297,6 @@ Namespace Foxtable.WinForm
             Dim dt As DataTable = If(String.IsNullOrEmpty(src), New DataTable(New System.Data.DataTable(gridName)) With {.Part = part}, Host.FindTable(src).DataTable)
             View = New Foxtable.Table(gridName, dt, part)
             View.Grid = Me
-            If def.Attribute("filter") IsNot Nothing Then View.Filter = CStr(def.Attribute("filter"))
-            If def.Attribute("sort") IsNot Nothing Then View.Sort = CStr(def.Attribute("sort"))
             If def.Attribute("cols") IsNot Nothing Then View.SetColVisibleWidth(CStr(def.Attribute("cols")))
             If CStr(def.Attribute("readonly")) = "true" Then View.AllowEdit = False
             For Each c In def.Elements("Col")

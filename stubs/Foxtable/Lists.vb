@@ -83,11 +83,6 @@ Namespace Foxtable.WinForm
                 Return New TreeNode(_nodes(index))
             End Get
         End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _nodes.Count
-            End Get
-        End Property
         Public Sub Clear()
             _nodes.Clear()
         End Sub
@@ -151,15 +146,6 @@ Namespace Foxtable.WinForm
             node.Text = newText
             Return True
         End Function
-
-        ''' <summary>The user presses a mouse button on the tree.</summary>
-        Public Sub PressMouse(button As SWF.MouseButtons, x As Integer, y As Integer)
-            Raise("MouseDown", New ControlMouseEventArgs(Form, Me, button, x, y))
-        End Sub
-
-        Public Sub DoubleClickNode()
-            Raise("DoubleClick", New TreeViewEventArgs(Form, Me, SelectedNode))
-        End Sub
 
         Public Sub StopRedraw()
             Tree.BeginUpdate()
@@ -278,11 +264,6 @@ Namespace Foxtable.WinForm
         Default Public ReadOnly Property Item(index As Integer) As ListViewGroup
             Get
                 Return New ListViewGroup(_lv.Groups(index))
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _lv.Groups.Count
             End Get
         End Property
     End Class

@@ -22,7 +22,7 @@ Namespace Foxtable.WinForm
 
         Friend Sub New(def As XElement)
             Me.Def = def
-            Part = If(CStr(def.Attribute("part")), "002_part")
+            Part = "002_part"
             Handlers = BindEvents(def, Part)
             For Each d In def.Descendants()
                 BindEvents(d, Part)
@@ -344,15 +344,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Property Left As Integer
-            Get
-                Return Inner.Left
-            End Get
-            Set(value As Integer)
-                Inner.Left = value
-            End Set
-        End Property
-
         Public Property Width As Integer
             Get
                 Return Inner.Width
@@ -518,7 +509,7 @@ Namespace Foxtable.WinForm
     Public Class CheckBox
         Inherits Control
         Friend Sub New(form As Form, def As XElement)
-            MyBase.New(form, def, New SWF.CheckBox With {.AutoSize = True, .Checked = CStr(def.Attribute("checked")) = "true"})
+            MyBase.New(form, def, New SWF.CheckBox With {.AutoSize = True})
             AddHandler Box.CheckedChanged, Sub() If Suppress = 0 Then Fire("CheckedChanged")
         End Sub
         Private ReadOnly Property Box As SWF.CheckBox
@@ -564,19 +555,8 @@ Namespace Foxtable.WinForm
                 Return _items.Count
             End Get
         End Property
-        Default Public ReadOnly Property Item(index As Integer) As Object
-            Get
-                Return _items(index)
-            End Get
-        End Property
         Public Sub Insert(index As Integer, item As Object)
             _owner.InsertItem(index, CStr(item))
-        End Sub
-        Public Sub Add(item As Object)
-            _owner.InsertItem(_items.Count, CStr(item))
-        End Sub
-        Public Sub Clear()
-            _owner.SetItems(New String() {}, Nothing)
         End Sub
     End Class
 
@@ -623,7 +603,7 @@ Namespace Foxtable.WinForm
         Private Sub LoadSource()
             Dim src = CStr(Def.Attribute("list"))
             If String.IsNullOrEmpty(src) Then Return
-            Dim rows = Host.FindTable(src).DataTable.Select(If(CStr(Def.Attribute("filter")), ""), If(CStr(Def.Attribute("sort")), ""))
+            Dim rows = Host.FindTable(src).DataTable.Select(If(CStr(Def.Attribute("filter")), ""))
             Dim col = CStr(Def.Attribute("display"))
             SetItems(rows.ConvertAll(Function(r) CStr(r(col))), rows)
         End Sub
@@ -752,7 +732,6 @@ Namespace Foxtable.WinForm
 
         Friend Sub New(form As Form, def As XElement)
             MyBase.New(form, def, New SWF.ListBox With {.Width = 140, .Height = 80, .IntegralHeight = False})
-            If def.Attribute("items") IsNot Nothing Then SetItems(ComboBox.Split(CStr(def.Attribute("items"))), Nothing)
             AddHandler List.SelectedIndexChanged, Sub()
                                                       If Suppress > 0 Then Return
                                                       Fire("SelectedIndexChanged")
@@ -831,7 +810,7 @@ Namespace Foxtable.WinForm
     Public Class TextBox
         Inherits Control
         Friend Sub New(form As Form, def As XElement)
-            MyBase.New(form, def, New SWF.TextBox With {.Width = 160, .Multiline = CStr(def.Attribute("multiline")) = "true", .UseSystemPasswordChar = CStr(def.Attribute("password")) = "true"})
+            MyBase.New(form, def, New SWF.TextBox With {.Width = 160, .UseSystemPasswordChar = CStr(def.Attribute("password")) = "true"})
             AddHandler Inner.TextChanged, Sub() If Suppress = 0 AndAlso Not Inner.Focused Then CheckValue()
         End Sub
         Public Overrides Property Value As Object
@@ -998,11 +977,6 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Text As String
             Get
                 Return Page.Text
-            End Get
-        End Property
-        Public ReadOnly Property Name As String
-            Get
-                Return Page.Name
             End Get
         End Property
     End Class
