@@ -194,9 +194,9 @@ Namespace Foxtable
             Finally
                 Quiet -= 1
             End Try
-            Host.RaiseData(Part, "DataRowAdding", New DataRowEventArgs(Me, New DataRow(Me, r)))
+            Host.RaiseData(Part, "DataRowAdding", New DataRowEventArgs(New DataRow(Me, r)))
             Base.Rows.Add(r)
-            Host.RaiseData(Part, "DataRowAdded", New DataRowEventArgs(Me, New DataRow(Me, r)))
+            Host.RaiseData(Part, "DataRowAdded", New DataRowEventArgs(New DataRow(Me, r)))
             Return r
         End Function
 

@@ -185,30 +185,20 @@ Namespace Foxtable
     Public Class DrawRowEventArgs
         Inherits EventArgs
         Public Property Table As Table
-        Public Property Row As Row
         Public Property Height As Integer
-        Public Sub New(table As Table, row As Row, height As Integer)
+        Public Sub New(table As Table, height As Integer)
             Me.Table = table
-            Me.Row = row
             Me.Height = height
         End Sub
     End Class
 
     Public Class BeforeShowContextMenuEventArgs
         Inherits EventArgs
-        Public Property Table As Table
         Public Property Cancel As Boolean
-        Public Sub New(table As Table)
-            Me.Table = table
-        End Sub
     End Class
 
     Public Class FilterEventArgs
         Inherits EventArgs
-        Public Property Table As Table
-        Public Sub New(table As Table)
-            Me.Table = table
-        End Sub
     End Class
 
     Public Class BeforeGetImageEventArgs
@@ -217,10 +207,8 @@ Namespace Foxtable
 
     Public Class KeyEventArgs
         Inherits EventArgs
-        Public Property Table As Table
         Public Property KeyCode As SWF.Keys
-        Public Sub New(table As Table, key As SWF.Keys)
-            Me.Table = table
+        Public Sub New(key As SWF.Keys)
             KeyCode = key
         End Sub
     End Class
@@ -244,20 +232,14 @@ Namespace Foxtable
 
     Public Class DataRowEventArgs
         Inherits EventArgs
-        Public Property DataTable As DataTable
         Public Property DataRow As DataRow
-        Public Sub New(table As DataTable, row As DataRow)
-            DataTable = table
+        Public Sub New(row As DataRow)
             DataRow = row
         End Sub
     End Class
 
     Public Class RibbonButtonEventArgs
         Inherits EventArgs
-        Public Property Sender As Object
-        Public Sub New(sender As Object)
-            Me.Sender = sender
-        End Sub
     End Class
 
     ''' <summary>The project's SystemIdle event: IdleTime is the time in ms since the user's last key or mouse input.</summary>

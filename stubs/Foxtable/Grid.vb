@@ -122,7 +122,7 @@ Namespace Foxtable
                         Rows(n).ReadOnly = True
                         Rows(n).DefaultCellStyle.BackColor = System.Drawing.Color.LightYellow
                     Else
-                        Dim args As New DrawRowEventArgs(View, New Row(View, DirectCast(entry, System.Data.DataRow)), If(View.DefaultRowHeight > 0, View.DefaultRowHeight, RowTemplate.Height))
+                        Dim args As New DrawRowEventArgs(View, If(View.DefaultRowHeight > 0, View.DefaultRowHeight, RowTemplate.Height))
                         Host.RaiseGrid(View, "BeforeDrawRow", args)
                         If args.Height > 0 Then Rows(n).Height = args.Height
                     End If
@@ -212,7 +212,7 @@ Namespace Foxtable
             Dim i = DataIndex(e.RowIndex)
             If i >= 0 AndAlso e.ColumnIndex >= 0 Then
                 If e.Button = SWF.MouseButtons.Right Then
-                    Host.RaiseGrid(View, "BeforeShowContextMenu", New BeforeShowContextMenuEventArgs(View))
+                    Host.RaiseGrid(View, "BeforeShowContextMenu", New BeforeShowContextMenuEventArgs())
                 Else
                     UserClick(i, Columns(e.ColumnIndex).Name, "Click", ModifierKeys)
                 End If
@@ -240,7 +240,7 @@ Namespace Foxtable
         Protected Overrides Sub OnKeyDown(e As SWF.KeyEventArgs)
             MyBase.OnKeyDown(e)
             Host.NoteInput()
-            Host.RaiseGrid(View, "KeyDown", New KeyEventArgs(View, e.KeyCode))
+            Host.RaiseGrid(View, "KeyDown", New KeyEventArgs(e.KeyCode))
         End Sub
 
         Protected Overrides Sub OnCellFormatting(e As SWF.DataGridViewCellFormattingEventArgs)
@@ -346,7 +346,7 @@ Namespace Foxtable.WinForm
 
         ''' <summary>The user presses a key in the grid.</summary>
         Public Sub PressKey(key As SWF.Keys)
-            Host.RaiseGrid(View, "KeyDown", New Foxtable.KeyEventArgs(View, key))
+            Host.RaiseGrid(View, "KeyDown", New Foxtable.KeyEventArgs(key))
         End Sub
 
         ''' <summary>The text a column Formatting handler gives a cell.</summary>

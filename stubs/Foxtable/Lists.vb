@@ -433,14 +433,6 @@ Namespace Foxtable.WinForm
                 Item.Available = value
             End Set
         End Property
-        Public Property Enabled As Boolean
-            Get
-                Return Item.Enabled
-            End Get
-            Set(value As Boolean)
-                Item.Enabled = value
-            End Set
-        End Property
         ''' <summary>The user clicks this menu item.</summary>
         Public Sub PerformClick()
             _strip.Clicked(Me)

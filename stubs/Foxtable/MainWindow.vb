@@ -22,7 +22,7 @@ Namespace Foxtable
                 Dim tb As New SWF.ToolStripButton(CStr(b.Attribute("text")))
                 AddHandler tb.Click, Sub()
                                          Host.NoteInput()
-                                         Host.Invoke(m, New RibbonButtonEventArgs(tb))
+                                         Host.Invoke(m, New RibbonButtonEventArgs())
                                      End Sub
                 _bar.Items.Add(tb)
                 _buttons(tb.Text) = tb

@@ -88,7 +88,7 @@ Namespace Foxtable
             Set(value As String)
                 _filter = If(value, "")
                 Rebuild()
-                Host.RaiseGrid(Me, "AfterFilter", New FilterEventArgs(Me))
+                Host.RaiseGrid(Me, "AfterFilter", New FilterEventArgs())
             End Set
         End Property
 
@@ -398,11 +398,6 @@ Namespace Foxtable
             Next
             Return l
         End Function
-        Public ReadOnly Property Count As Integer
-            Get
-                Return All().Count
-            End Get
-        End Property
         Default Public ReadOnly Property Item(name As String) As Col
             Get
                 Dim c = _t.DataTable.Base.Columns(name)

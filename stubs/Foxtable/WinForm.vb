@@ -344,15 +344,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Property Width As Integer
-            Get
-                Return Inner.Width
-            End Get
-            Set(value As Integer)
-                Inner.Width = value
-            End Set
-        End Property
-
         Public Property Height As Integer
             Get
                 Return Inner.Height
@@ -911,8 +902,6 @@ Namespace Foxtable.WinForm
                 Text = If(args.Text Is Nothing, "", args.Text.ToString())
             End Set
         End Property
-        ''' <summary>Tooltip text, as a Formatting handler sets it.</summary>
-        Public Property ToolTip As String
         Friend Overrides Sub Loaded()
             MyBase.Loaded()
             If Def.Attribute("bind") Is Nothing AndAlso Handlers.ContainsKey("Formatting") Then Value = Inner.Text
