@@ -44,6 +44,8 @@ Public Class SettingsTests
                    f.Open()
                    f.Controls("btn_tree").PerformClick()
                    Dim tree As WinForm.TreeView = f.Controls("fwTree")
+                   ' The tree and the building tabs stand side by side.
+                   Assert.Equal(tree.Top, f.Controls("Tab_loufang").Top)
                    Dim menu = f.Strips("楼房树右键菜单")
                    tree.SelectedNode = tree.Nodes(0)
                    menu.Items("新增楼房").PerformClick()
