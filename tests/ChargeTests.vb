@@ -197,7 +197,8 @@ Public Class ChargeTests
                    Assert.False(t.Opened)
                    Host.Open(dir)
                    Assert.Equal(1, DataTables("Waterfee").DataRows.Count)
-                   Assert.Equal({"100", "微信"}, {CStr(DataTables("Waterfee").Find("Serial = '" & serial & "'")("paid")), DataTables("Waterfee").Find("Serial = '" & serial & "'")("payment")})
+                   Dim saved = DataTables("Waterfee").Find("Serial = '" & serial & "'")
+                   Assert.Equal({"100", "微信"}, {CStr(saved("paid")), saved("payment")})
                    Dim l = DataTables("ChargeDetails").Find("Serial = '" & serial & "'")
                    Assert.Equal({"维修费", "120", "收费"}, {CStr(l("freeName")), CStr(l("xiaoji")), CStr(l("opType"))})
                    ' The line belongs to the contract, so the board's status check sees the item paid.

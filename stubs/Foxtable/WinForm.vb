@@ -982,7 +982,7 @@ Namespace Foxtable.WinForm
                 Tabs.ItemSize = New System.Drawing.Size(0, 1)
             End If
             For Each p In def.Elements("Page")
-                Dim page As New SWF.TabPage(CStr(p.Attribute("text"))) With {.Name = CStr(p.Attribute("text"))}
+                Dim page As New SWF.TabPage(CStr(p.Attribute("text")))
                 Dim flow = Form.NewFlow()
                 flow.Dock = SWF.DockStyle.Fill
                 page.Controls.Add(flow)
