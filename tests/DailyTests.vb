@@ -249,11 +249,12 @@ Public Class DailyTests
     <Fact>
     Public Sub D4_room_menu_tooltip_and_locate()
         Ui.Run(Sub()
-                   Ui.OpenProject()
+                   Dim dir = Ui.OpenProject()
                    Fixture.Building("一号楼", 1, 2)
                    Fixture.CheckIn(Fixture.Room("102房"), "王五", Today.AddYears(-2))
                    DataTables("RentManagement").DataRows(0)("ContractStatus") = False
                    Fixture.CheckIn(Fixture.Room("102房"), "李四", Today)
+                   Host.Open(dir)
                    Dim f = Forms("日常管理")
                    f.Open()
                    Dim lvw As WinForm.ListView = f.Controls("fwLvw")
@@ -265,7 +266,9 @@ Public Class DailyTests
                    Dim menu = f.Strips("房间菜单")
                    menu.Items("房间信息").PerformClick()
                    Assert.Equal("102房", Forms("编辑房间").Controls("fwName").Value)
-                   Forms("编辑房间").Close()
+                   Forms("编辑房间").Controls("fwArea").Value = 35.5
+                   Forms("编辑房间").Controls("fjSave").PerformClick()
+                   Assert.False(Forms("编辑房间").Opened)
                    menu.Items("文件柜").PerformClick()
                    Assert.True(Forms("文件柜").Opened)
                    Assert.EndsWith("102房", Forms("文件柜").Controls("Lab_路径").Text)
@@ -282,6 +285,8 @@ Public Class DailyTests
                    lvw.Position = 0
                    f.Controls("qdwz").PerformClick()
                    Assert.Equal("101房", Tables("fangwuTable").Current("fwName"))
+                   Host.Open(dir)
+                   Assert.Equal(35.5, DataTables("fangwuTable").Find("fwName = '102房'")("fwArea"))
                End Sub)
     End Sub
 

@@ -215,8 +215,10 @@ Partial Public Module UserCode
     Public Sub AEmSeM1u807LNsFzP(ByVal e As Foxtable.ControlEventArgs)
         DataTables("fangwuTable").Save()
         DataTables("CostSetting").Save()
-        Dim btn As WinForm.Button = Forms("基础设置").Controls("btn_sx")
-        btn.PerformClick()
+        If Forms("基础设置").Opened Then
+            Dim btn As WinForm.Button = Forms("基础设置").Controls("btn_sx")
+            btn.PerformClick()
+        End If
         e.Form.Close()
     End Sub
 
