@@ -75,6 +75,7 @@ Public Class MeterTests
                    Metered()
                    Reading("101房", Date.Today.AddMonths(-1), 100)
                    Reading("101房", Date.Today, 130)
+                   Reading("102房", Date.Today.AddMonths(-1), 200)
                    Dim f = OpenReadings()
                    f.Controls("ch_抄表状态").Fire("Click")
                    Assert.Equal("本月已抄表", f.Controls("ch_抄表状态").Value)
@@ -93,8 +94,13 @@ Public Class MeterTests
                    f.Strips("抄表工作").Items("删除").PerformClick()
                    Forms("抄表调整").Controls("OK").PerformClick()
                    Assert.True(Ui.Said("您确定要删除该条记录吗"))
-                   Assert.Equal(1, DataTables("yibiao").DataRows.Count)
+                   Assert.Equal(2, DataTables("yibiao").DataRows.Count)
                    Assert.Equal(0, t.Rows.Count)
+                   ' A reading entered after the delete gets an ID of its own.
+                   f.Controls("ch_抄表状态").Value = "本月未抄表"
+                   f.Strips("抄表工作").Items("单个录入").PerformClick()
+                   Dim ids = DataTables("yibiao").Select("").Select(Function(r) CInt(r("ID"))).ToList()
+                   Assert.Equal(3, ids.Distinct().Count())
                End Sub)
     End Sub
 

@@ -107,6 +107,16 @@ Public Class RoomTests
                    Host.Open(dir)
                    Assert.Null(DataTables("shebei").Find("roomID = " & room))
                    Assert.Equal(1, DataTables("shebei").DataRows.Count)
+                   ' A device added after another was deleted gets an ID of its own.
+                   f = OpenRoom("101房")
+                   f.Controls("TabControl1").SelectedIndex = 1
+                   f.Controls("新增设备").PerformClick()
+                   f.Controls("新增设备").PerformClick()
+                   Tables("shebei").Position = 0
+                   f.Controls("删除设备").PerformClick()
+                   f.Controls("新增设备").PerformClick()
+                   Dim ids = DataTables("shebei").Select("roomID = " & room).Select(Function(r) CInt(r("ID"))).ToList()
+                   Assert.Equal(2, ids.Distinct().Count())
                End Sub)
     End Sub
 

@@ -183,9 +183,8 @@ Partial Module UserCode
                     Exit Sub
                 End If
                 Dim Row_add As Row = fangwutable.AddNew
-                ' After AddNew the count includes the new row. With 5 existing rows, the new ID is
-                ' 6.
-                Row_add("ID") = OO_00oOO.DataTables("fangwuTable").DataRows.Count
+                ' The ID is copied from the table's auto-number column.
+                Row_add("ID") = Row_add("_Identify")
                 Row_add("louID") = 0
                 Row_add("fuID") = 0
                 Row_add("fwName") = textname.Value
@@ -193,7 +192,7 @@ Partial Module UserCode
                 Dim num_input As Integer = 10
                 Dim Table_CS As DataTable = OO_00oOO.DataTables("CostSetting")
                 ' Each new building gets 10 CostSetting rows with senID and sortID running 1 to 10
-                ' and lfID 0. Each row's ID is the row count after its own AddNew.
+                ' and lfID 0. Each row's ID is copied from its auto-number column.
                 For i As Integer = 1 To num_input
                     Dim dr_KF As DataRow = Table_CS.AddNew(1)
                     dr_KF.Item("selected") = False
@@ -201,7 +200,7 @@ Partial Module UserCode
                     dr_KF.Item("senID") = i
                     dr_KF.Item("lfID") = 0
                     dr_KF.Item("sortID") = i
-                    dr_KF.Item("ID") = OO_00oOO.DataTables("CostSetting").DataRows.Count
+                    dr_KF.Item("ID") = dr_KF.Item("_Identify")
                 Next
                 Table_CS.Save()
             Case "新增楼层" '添加楼层
@@ -214,7 +213,7 @@ Partial Module UserCode
                     Exit Sub
                 End If
                 Dim Row_add As Row = fangwutable.AddNew
-                Row_add("ID") = OO_00oOO.DataTables("fangwuTable").DataRows.Count
+                Row_add("ID") = Row_add("_Identify")
                 Row_add("fuID") = fang_System.SelectedNode.Name
                 Row_add("louID") = fang_System.SelectedNode.Name
                 Row_add("fwName") = textname.Value

@@ -178,7 +178,7 @@ Partial Public Module UserCode
         Dim shebeiTable As Table = Tables("shebei")
         Dim fwTable As Table = Tables("fangwuTable")
         Dim shebeiRow As Row = shebeiTable.AddNew
-        shebeiRow("ID") = shebeiTable.DataTable.DataRows.Count
+        shebeiRow("ID") = shebeiRow("_Identify")
         shebeiRow("roomID") = fwTable.Current("ID")
     End Sub
 

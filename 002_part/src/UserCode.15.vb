@@ -294,9 +294,8 @@ Partial Public Module UserCode
 
         With WaterfeeTable
             Dim sfdan As Foxtable.Row = .AddNew()
-            ' The ID is read after AddNew, so it is the row count including the new row. With 5
-            ' rows already present, the new slip gets ID 6.
-            sfdan("ID") = sfdan.Table.DataTable.DataRows.Count
+            ' The ID is copied from the table's auto-number column, as for the detail lines.
+            sfdan("ID") = sfdan("_Identify")
             sfdan("louID") = FangWuTable.Current("louID")
             sfdan("roomID") = FangWuTable.Current("ID")
             sfdan("rentID") = rentTable.Current("ID")

@@ -269,8 +269,8 @@ Partial Public Module UserCode
 
         With tabWater
             Dim rowWater = .AddNew
-            ' The ID is the DataRows count read after the new row is added.
-            rowWater!ID = rowWater.Table.DataTable.DataRows.Count
+            ' The ID is copied from the table's auto-number column.
+            rowWater!ID = rowWater!_Identify
             rowWater!louID = tabfw.Current!louID
             rowWater!roomID = tabfw.Current.Item("ID")
             rowWater!rentID = tabRent.Current.Item("ID")
@@ -343,8 +343,8 @@ Partial Public Module UserCode
         tabFangwu = OO_00oOO.Tables("fangwuTable")
 
         rowSheBei = tabSheBei.AddNew
-        ' The ID is the row count read after AddNew.
-        rowSheBei!ID = tabSheBei.DataTable.DataRows.Count
+        ' The ID is copied from the table's auto-number column.
+        rowSheBei!ID = rowSheBei!_Identify
         rowSheBei!roomID = tabFangwu.Current.Item("ID")
     End Sub
 

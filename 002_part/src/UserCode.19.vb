@@ -106,9 +106,8 @@ Public Module UserCode
                 End If
             Case "补录", "单个录入", "换表"
                 Dim rowyibiao As Row = dtyibiao.AddNew()
-                ' The count already includes the new row, so with 50 existing rows the new ID is
-                ' 51.
-                rowyibiao.Item("ID") = dtyibiao.DataTable.DataRows.Count
+                ' The ID is copied from the table's auto-number column.
+                rowyibiao.Item("ID") = rowyibiao.Item("_Identify")
                 rowyibiao.Item("roomID") = rowdetail("roomID")
                 rowyibiao.Item("lfID") = rowdetail("lfID")
                 rowyibiao.Item("freeID") = rowdetail("freeID")

@@ -55,9 +55,8 @@ Partial Public Module UserCode
         If result = DialogResult.Yes Then
             For Each row2 In faceTable.Select("xuan = 1")
                 row = yibiaoTable.AddNew()
-                ' The ID is the row count taken after AddNew. If the new row is counted, 10
-                ' existing rows give ID 11.
-                row.Item("ID") = yibiaoTable.DataRows.Count
+                ' The ID is copied from the table's auto-number column.
+                row.Item("ID") = row.Item("_Identify")
                 row.Item("roomID") = row2.Item("roomID")
                 row.Item("freeID") = row2.Item("freeID")
                 row.Item("ybName") = row2.Item("ybName")

@@ -139,7 +139,7 @@ Partial Public Module UserCode
         End With
 
         Dim sfdan As Foxtable.Row = Tables("Waterfee").AddNew()
-        sfdan("ID") = sfdan.Table.DataTable.DataRows.Count
+        sfdan("ID") = sfdan("_Identify")
         sfdan("louID") = room("louID")
         sfdan("roomID") = room("ID")
         sfdan("rentID") = Tables("RentManagement").Current("ID")

@@ -25,8 +25,8 @@ Partial Public Module UserCode
             Dim row As Foxtable.Row
             row = table.AddNew()
             If row Is Nothing Then Exit Sub
-            ' The count already includes the new row, so with 5 rows the new ID is 6.
-            row("ID") = OO_00oOO.DataTables("fangwuTable").DataRows.Count
+            ' The ID is copied from the table's auto-number column.
+            row("ID") = row("_Identify")
             row("fuID") = tree.SelectedNode.Name
             row("louID") = tree.SelectedNode.ParentNode.Name
             row("levelType") = "房间"
@@ -34,7 +34,7 @@ Partial Public Module UserCode
             n = 10 '费用行数
             dt = OO_00oOO.DataTables("CostSetting")
             ' Each new room gets ten blank fee rows, with senID and sortID running 1 to 10. Each
-            ' ID is likewise the row count after adding.
+            ' ID is likewise copied from its auto-number column.
             For i As Integer = 1 To n
                 dr = dt.AddNew(1)
                 dr.Item("selected") = False
@@ -42,7 +42,7 @@ Partial Public Module UserCode
                 dr.Item("lfID") = row("louID")
                 dr.Item("senID") = i
                 dr.Item("sortID") = i '默认序号相同
-                dr.Item("ID") = dt.DataRows.Count
+                dr.Item("ID") = dr.Item("_Identify")
             Next
         ElseIf btn_sx.Text = "修改房间" Then
             e.Form.Text = "修改房间"
