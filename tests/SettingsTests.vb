@@ -77,6 +77,34 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub S1_a_building_is_deleted_after_its_floors_and_the_tree_refreshes_empty()
+        Ui.Run(Sub()
+                   Ui.OpenProject()
+                   Dim f = Forms("基础设置")
+                   f.Open()
+                   f.Controls("btn_tree").PerformClick()
+                   Dim tree As WinForm.TreeView = f.Controls("fwTree")
+                   Dim menu = f.Strips("楼房树右键菜单")
+                   tree.SelectedNode = tree.Nodes(0)
+                   menu.Items("新增楼房").PerformClick()
+                   Forms("编辑楼房").Controls("TextName").Value = "A'座"
+                   Forms("编辑楼房").Controls("确定").PerformClick()
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0)
+                   menu.Items("新增楼层").PerformClick()
+                   Forms("编辑楼房").Controls("TextName").Value = "1层"
+                   Forms("编辑楼房").Controls("确定").PerformClick()
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+                   menu.Items("删除楼层").PerformClick()
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0)
+                   menu.Items("删除楼房").PerformClick()
+                   Assert.False(Ui.Said("楼房下有楼层"))
+                   Assert.False(DataTables("fangwuTable").Find("fwName = 'A''座'")("usingState"))
+                   f.Controls("btn_tree").PerformClick()
+                   Assert.Equal(0, tree.Nodes(0).Nodes.Count)
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Fee_template_spreads_to_the_rooms_but_not_to_a_room_set_on_its_own()
         Ui.Run(Sub()
                    Ui.OpenProject()

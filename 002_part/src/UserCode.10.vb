@@ -53,7 +53,7 @@ Partial Module UserCode
 
 
         Dim comb_lslf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_lslf")
-        dr_house = Table_fangwu.DataTable.Find("fwName = '" & comb_lslf.Value & "'")
+        dr_house = Table_fangwu.DataTable.Find("fwName = '" & Replace(comb_lslf.Value, "'", "''") & "' and fuID = 0")
         Dim date_start As Foxtable.WinForm.DateTimePicker = e.Form.Controls("流水时段开始")
         Dim date_end As Foxtable.WinForm.DateTimePicker = e.Form.Controls("流水时段结束")
         Dim comb_shouFaye As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_jzlx")
@@ -176,7 +176,7 @@ Partial Module UserCode
             Case "新增楼房"
                 ' Building names must be unique among top-level rows (fuID = 0). On a clash,
                 ' nothing is added and the form stays open.
-                dr_fang = fangwutable.DataTable.Find("fwName = '" & textname.Value & "' and fuID = 0")
+                dr_fang = fangwutable.DataTable.Find("fwName = '" & Replace(textname.Value, "'", "''") & "' and fuID = 0")
                 If dr_fang IsNot Nothing Then
                     MessageBox.Show("已经存在相同名称的楼房了,请使用其他名字!", "提示")
 
@@ -206,7 +206,7 @@ Partial Module UserCode
             Case "新增楼层" '添加楼层
                 ' Floor names only need to be unique under the selected building, whose node Name
                 ' holds its ID.
-                dr_fang = fangwutable.DataTable.Find("fwName = '" & textname.Value & "' and fuID = " & fang_System.SelectedNode.Name)
+                dr_fang = fangwutable.DataTable.Find("fwName = '" & Replace(textname.Value, "'", "''") & "' and fuID = " & fang_System.SelectedNode.Name)
                 If dr_fang IsNot Nothing Then
                     MessageBox.Show("已经存在相同名称的楼层了,请使用其他名字!", "提示")
 

@@ -31,7 +31,7 @@ Partial Public Module UserCode
        Select Case e.Node.Level
            Case 1 '楼房
                '检查重名
-               If fw_tree.Find("[fwName] = '" & e.NewText & "' and [fuID] =  0") IsNot Nothing Then
+               If fw_tree.Find("[fwName] = '" & Replace(e.NewText, "'", "''") & "' and [fuID] =  0") IsNot Nothing Then
                    MessageBox.Show("已经有相同名称的楼房了", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                    e.Cancel = True
                    Exit Sub
@@ -47,7 +47,7 @@ Partial Public Module UserCode
                End If
            Case 2 '楼层
                '检查重名
-               If fw_tree.Find("[fwName] = '" & e.NewText & "' and [fuID] =  " & e.Node.ParentNode.Name) IsNot Nothing Then
+               If fw_tree.Find("[fwName] = '" & Replace(e.NewText, "'", "''") & "' and [fuID] =  " & e.Node.ParentNode.Name) IsNot Nothing Then
                    MessageBox.Show("已经有相同名称的楼层了", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                    e.Cancel = True
                    Exit Sub
@@ -56,13 +56,13 @@ Partial Public Module UserCode
                list_fw.Groups(0).Text = e.NewText
                '修改树
                fw_tree.ReplaceFor("fwName", e.NewText, "[ID] = " & e.Node.Name)
-               ' When the floor box shows the renamed floor, only its value changes. Otherwise its
-               ' list is rebuilt from the building chosen in fwLouFang, after ReplaceFor, so the
-               ' new name is already in it.
+               ' When the boxes show the renamed floor of its building, only the floor value
+               ' changes. Otherwise its list is rebuilt from the building chosen in fwLouFang,
+               ' after ReplaceFor, so the new name is already in it.
                If Forms("日常管理").Opened = True Then
                    Dim fw_combo_lf As Foxtable.WinForm.ComboBox = Forms("日常管理").Controls("fwLouFang")
                    Dim fw_combo_lc As Foxtable.WinForm.ComboBox = Forms("日常管理").Controls("fwLouCeng")
-                   If e.Node.Text = fw_combo_lc.Value Then
+                   If e.Node.Text = fw_combo_lc.Value AndAlso e.Node.ParentNode.Text = fw_combo_lf.Value Then
                        fw_combo_lc.Value = e.NewText
                    Else
                        Dim lf_row As Foxtable.DataRow = fw_combo_lf.SelectedItem
@@ -88,7 +88,7 @@ Partial Public Module UserCode
    '(e.X, e.Y)为鼠标相对控件的位置
     Sub fwTree_MouseDown(e As Foxtable.ControlMouseEventArgs)
         '右键的话弹出右键菜单
-        If e.Button = MouseButtons.Right Then
+        If e.Button = MouseButtons.Right AndAlso e.Sender.SelectedNode IsNot Nothing Then
             Dim stripFw As Foxtable.WinForm.Strip = e.Form.Strips("楼房树右键菜单")
             ' The menu items depend on the selected node's level, not the node under the cursor.
             ' Any other level leaves the previous visibility in place.
@@ -177,13 +177,13 @@ Partial Public Module UserCode
                 nodeFw.Nodes.Add(row_louCeng("ID"), row_louCeng("fwName"), "Field.ico")
             Next
             ' A building whose name matches the sender's text is selected and expanded. "刷新树"
-            ' selects the first building instead.
+            ' selects the first building instead, when there is one.
             If row("fwName") = e.Sender.Text Then
                 tree_fw.SelectedNode = nodeFw
                 nodeFw.ExpandAll
             End If
         Next
-        If e.Sender.Text = "刷新树" Then
+        If e.Sender.Text = "刷新树" AndAlso tree_fw.Nodes(0).Nodes.Count > 0 Then
             tree_fw.SelectedNode = tree_fw.Nodes(0).Nodes(0)
             tree_fw.Nodes(0).Nodes(0).Expand
         End If
@@ -228,7 +228,7 @@ Partial Public Module UserCode
         Dim List_charges As New List(Of Foxtable.DataRow)
 
         Dim house_combo_lf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_fjlslf") '楼房
-        Dim row_lf As Foxtable.DataRow = t_house.DataTable.Find("fwName = '" & house_combo_lf.Value & "'")
+        Dim row_lf As Foxtable.DataRow = t_house.DataTable.Find("fwName = '" & Replace(house_combo_lf.Value, "'", "''") & "' and fuID = 0")
         Dim dtp_kssj As Foxtable.WinForm.DateTimePicker = e.Form.Controls("房间流水开始")
         Dim dtp_jssj As Foxtable.WinForm.DateTimePicker = e.Form.Controls("房间流水结束")
         Dim combo_type As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_jzlx")

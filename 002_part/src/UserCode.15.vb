@@ -36,9 +36,9 @@ Partial Public Module UserCode
             Case "删除楼房"
                 Dim dr As DialogResult = MessageBox.Show("您确定要删除选中的楼房吗 ?删除后数据将不可恢复,请谨慎操作", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                 If dr = Windows.Forms.DialogResult.Yes Then
-                    ' A building cannot be deleted while any row still names it as parent (fuID),
-                    ' so its floors must be deleted first.
-                    Dim tempRow As Foxtable.DataRow = fangwuTable.DataTable.Find("fuID  = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name)
+                    ' A building cannot be deleted while any floor in use still names it as parent
+                    ' (fuID), so its floors must be deleted first.
+                    Dim tempRow As Foxtable.DataRow = fangwuTable.DataTable.Find("fuID  = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name & " and usingState = 1")
                     If tempRow IsNot Nothing Then
                         MessageBox.Show("楼房下有楼层,不允许删除楼房,请先删除楼层!", "提示")
                         Exit Sub

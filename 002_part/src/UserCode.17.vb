@@ -76,7 +76,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Dim row = DataTables("fangwuTable").Find("fwName = '" & Comb_Fang.Value & "'")
+        Dim row = DataTables("fangwuTable").Find("fwName = '" & Replace(Comb_Fang.Value, "'", "''") & "' and fuID = 0")
         ' An empty filter with a sort returns the row with the earliest payDate, and the DESC sort
         ' below returns the latest.
         Dim mindrow = tb.Find("", "payDate")

@@ -12,7 +12,7 @@ Partial Public Module UserCode
         yearBox = CType(e.Form.Controls("Comb_annf"), Foxtable.WinForm.ComboBox)
         ' This row is read only when a single building is chosen, and it is matched by building
         ' name.
-        Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("fangwuTable").Find("fwName = '" & louBox.Value & "'")
+        Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("fangwuTable").Find("fwName = '" & Replace(louBox.Value, "'", "''") & "' and fuID = 0")
         '定义CrossTableBuilder对象
         ctb1 = New Foxtable.CrossTableBuilder("统计表3", OO_00oOO.DataTables("ChargeDetails")) '定义交叉表
         With ctb1

@@ -83,6 +83,11 @@ Namespace Foxtable.WinForm
                 Return New TreeNode(_nodes(index))
             End Get
         End Property
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _nodes.Count
+            End Get
+        End Property
         Public Sub Clear()
             _nodes.Clear()
         End Sub
