@@ -37,6 +37,12 @@ Public Class MeterTests
         Ui.Run(Sub()
                    Dim dir = Ui.OpenProject()
                    Metered()
+                   ' A building without meters lists nothing.
+                   Fixture.Building("二号楼", 1, 1)
+                   Forms("水电抄表").Open()
+                   Forms("水电抄表").Controls("cbloufang").Value = "二号楼"
+                   Forms("水电抄表").Controls("btn_sx").PerformClick()
+                   Assert.True(Ui.Said("请选择您要抄表的仪表"))
                    Dim f = OpenReadings()
                    Dim grid As WinForm.TableControl = f.Controls("chaobiaoTable")
                    Dim t = grid.Table
@@ -203,6 +209,9 @@ Public Class MeterTests
                    Reading("101房", #2/10/2023#, 100)
                    Reading("101房", #3/5/2023#, 120)
                    Reading("101房", #3/25/2023#, 150)
+                   ' 102房's April reading was entered afterwards, with one reading before it.
+                   Reading("102房", #2/10/2023#, 50)
+                   Reading("102房", #4/5/2023#, 70, "补录")
                    Dim f = Forms("水电抄表")
                    f.Open()
                    f.Controls("TabControl1").SelectedIndex = 1
@@ -225,10 +234,10 @@ Public Class MeterTests
                    Assert.DoesNotContain("读数: 100", t.ToolTipText)
                    f.Controls("Comb_filter").Value = "用量"
                    f.Controls("btn_chaxun").PerformClick()
-                   Assert.Equal({0.0, 30.0}, {t.Rows(0)("2"), t.Rows(0)("3")})
+                   Assert.Equal({0.0, 30.0, 20.0}, {t.Rows(0)("2"), t.Rows(0)("3"), t.Rows(1)("4")})
                    f.Controls("Comb_filter").Value = "金额"
                    f.Controls("btn_chaxun").PerformClick()
-                   Assert.Equal(60.0, t.Rows(0)("3"))
+                   Assert.Equal({60.0, 40.0}, {t.Rows(0)("3"), t.Rows(1)("4")})
                End Sub)
     End Sub
 

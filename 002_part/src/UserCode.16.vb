@@ -371,6 +371,10 @@ Partial Public Module UserCode
             MessageBox.Show("请选择您要抄表的楼房!", "提示")
             Return
         End If
+        If ybList.SelectedValue Is Nothing Then
+            MessageBox.Show("请选择您要抄表的仪表!", "提示")
+            Return
+        End If
         '表及变量
         Dim dtRoom As Foxtable.DataTable = DataTables("fangwuTable")
         Dim dtCb As Foxtable.DataTable = DataTables("CostSetting")

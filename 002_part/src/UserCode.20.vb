@@ -30,7 +30,7 @@ Partial Public Module UserCode
             ' A reading dated in the current month needs an earlier record for the same room and
             ' fee name. A reading dated in an earlier month is accepted as the base reading, so a
             ' room's first entry must be backdated.
-            If yibiaoTable.Find("roomID = " & row2.Item("roomID") & "and freeName = '" & row2.Item("freeName") & "'") Is Nothing And date3.Month = Date.Today.Month Then
+            If yibiaoTable.Find("roomID = " & row2.Item("roomID") & "and freeName = '" & Replace(row2.Item("freeName"), "'", "''") & "'") Is Nothing And date3.Month = Date.Today.Month And date3.Year = Date.Today.Year Then
                 MessageBox.Show(row2.Item("roomName") & "  未录入表底读数!请先录入表底读数!" & vbCrLf & "操作步骤:" & vbCrLf & "1.将抄表日期设置未本月之前任何月份:" & vbCrLf & "2.录入表底读数,点击保存即可!")
                 Exit Sub
             End If

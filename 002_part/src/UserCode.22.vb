@@ -172,8 +172,13 @@ Partial Public Module UserCode
                                         Case "补录"
                                             ' A 补录 row skips the next reading and measures against
                                             ' the one after it. E.g. 150, 140, 120 gives 150-120 =
-                                            ' 30.
-                                            R(c.Name) = allRow(0).Item("dushu") - allRow(2).Item("dushu")
+                                            ' 30. With only one earlier reading it measures against
+                                            ' that one.
+                                            If allRow.Count > 2 Then
+                                                R(c.Name) = allRow(0).Item("dushu") - allRow(2).Item("dushu")
+                                            Else
+                                                R(c.Name) = allRow(0).Item("dushu") - allRow(1).Item("dushu")
+                                            End If
                                         Case Else
                                             R(c.Name) = allRow(0).Item("dushu") - allRow(1).Item("dushu")
                                     End Select
@@ -221,7 +226,11 @@ Partial Public Module UserCode
                                                     * allRow(0).Item("Price")
                                             End If
                                         Case "补录"
-                                            R(c.Name) = (allRow(0).Item("dushu") - allRow(2).Item("dushu")) * allRow(0).Item("Price")
+                                            If allRow.Count > 2 Then
+                                                R(c.Name) = (allRow(0).Item("dushu") - allRow(2).Item("dushu")) * allRow(0).Item("Price")
+                                            Else
+                                                R(c.Name) = (allRow(0).Item("dushu") - allRow(1).Item("dushu")) * allRow(0).Item("Price")
+                                            End If
                                         Case Else
                                             R(c.Name) = (allRow(0).Item("dushu") - allRow(1).Item("dushu")) _
                                                     * allRow(0).Item("Price")
