@@ -32,6 +32,8 @@ Public Class DailyTests
                    Assert.Equal("Waterfee", MainTable.Name)
                    home.Controls("按年统计").PerformClick()
                    Assert.Equal("按年统计", Forms("财务中心").Controls("TabControl1").SelectedPage.Text)
+                   home.Controls("本月统计").PerformClick()
+                   Assert.Equal(Format(Today, "MM"), Forms("财务中心").Controls("Comb_byyf").Value)
                End Sub)
     End Sub
 

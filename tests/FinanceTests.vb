@@ -167,9 +167,12 @@ Public Class FinanceTests
                    Assert.Equal({"收入", "支出", "利润"}, Enumerable.Range(0, 3).Select(Function(i) chart.SeriesList(i).Text).ToArray())
                    ' Each bar shows its value where the label asks for it ({#YVAL}).
                    Assert.Contains("收入  1月: 0  2月: 0  3月: 900  4月: 0", chart.Text)
+                   Fixture.Slip(Fixture.Room("102房"), New Date(Y, 3, 12), True, "水费", 0.4)
                    f.Controls("饼图").PerformClick()
                    Assert.Equal(ChartTypeEnum.Pie, chart.ChartType)
-                   Assert.Equal({"租金(900)", "押金(-500)"}, Enumerable.Range(0, chart.SeriesList.Count).Select(Function(i) chart.SeriesList(i).Text).ToArray())
+                   Assert.Equal({"租金(900)", "押金(-500)", "水费(0.4)"}, Enumerable.Range(0, chart.SeriesList.Count).Select(Function(i) chart.SeriesList(i).Text).ToArray())
+                   ' Each slice's share is of the year's whole total (400.4).
+                   Assert.Equal("224.78%", chart.SeriesList(0).DataLabelText)
                End Sub)
     End Sub
 
@@ -223,6 +226,11 @@ Public Class FinanceTests
                    Assert.Equal(2, f.Controls("TabControl1").SelectedIndex)
                    Assert.Equal({"一号楼", "03"}, Texts(f, "Comb_bylf", "Comb_byyf"))
                    Assert.Equal({"-500", "900"}, Col(Tables("财务中心_Table_本月情况"), "合计"))
+                   ' A month of two digits opens as itself.
+                   Fixture.Slip(Fixture.Room("102房"), New Date(Y, 10, 8), True, "租金", 900)
+                   f.Controls("btn_tjsx").PerformClick()
+                   grid.DoubleClickCell(1, "月份")
+                   Assert.Equal("10", f.Controls("Comb_byyf").Text)
                End Sub)
     End Sub
 
@@ -313,6 +321,9 @@ Public Class FinanceTests
                    Assert.Equal({s(2)}, Col(t, "流水号"))
                    Assert.Equal({"张三"}, Col(t, "付款人"))
                    tree.SelectedNode = tree.Nodes(0)
+                   Assert.Equal({s(1), s(2)}, Col(t, "流水号"))
+                   ' A floor's rooms come in date order, as the date subtotals need.
+                   tree.SelectedNode = tree.Nodes(0).Nodes(0)
                    Assert.Equal({s(1), s(2)}, Col(t, "流水号"))
                    f.Controls("房间流水打印").PerformClick()
                    Assert.Equal("房屋租赁管理 【一号楼】", Printed()(0))

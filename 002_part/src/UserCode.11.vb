@@ -251,8 +251,8 @@ Partial Public Module UserCode
                     Dim list_lc As List(Of Foxtable.DataRow) = t_house.DataTable.Select("fuID = " & tree_room.SelectedNode.Name)
                     Select Case combo_type.Value
                         Case "全部"
-                            ' Rooms are queried one at a time and appended, so the rows are
-                            ' ordered by room first and by date only within each room.
+                            ' Rooms are queried one at a time and appended; the rows are put
+                            ' in date order below.
                             For Each row_room As Foxtable.DataRow In list_lc
                                 List_waterfee.AddRange(t_waterfee.DataTable.Select("payDate > = #" & dtp_kssj.Value & "# and payDate <= #" & dtp_jssj.Value & "# and Houston = 1 and roomID = " & row_room("ID"),"payDate ,louID" ))
                             Next
@@ -265,6 +265,8 @@ Partial Public Module UserCode
                                 List_waterfee.AddRange (t_waterfee.DataTable.Select("payDate > = #" & dtp_kssj.Value & "# and payDate <= #" & dtp_jssj.Value & "# and Houston = 1 and opType = '退费'  and roomID = " & row_room("ID"),"payDate ,louID"))
                             Next
                     End Select
+                    ' The rooms' rows are put in date order, as the subtotals on 收费日期 need.
+                    List_waterfee.Sort(Function(a, b) Date.Compare(a("payDate"), b("payDate")))
                 Case 2 '房间
                     Select Case combo_type.Value
                         Case "全部"

@@ -335,17 +335,17 @@ Partial Public Module UserCode
         Dim m As Integer = 1
         Dim hhh As String
         Dim k As Integer
-        ' This builds zero-padded months up to the current month, for example 01|02|03 in March.
-        ' 317 uses the same format so the value matches a list entry.
+        ' This builds two-digit months up to the current month, for example 01|02|03 in March.
+        ' The value below uses the same format so it matches a list entry.
         For k = m To Date.Today.Month
-            hhh = hhh & "|0" & k
+            hhh = hhh & "|" & Format(k, "00")
         Next k
         table1.ComboList = hhh.Trim("|")
         If table3.Items.Count > 0 Then
             table3.SelectedIndex = 0
         End If
         table2.Value = Date.Today.Year
-        table1.Value = "0" & Date.Today.Month
+        table1.Value = Format(Date.Today.Month, "00")
 
         Dim table As WinForm.TabControl = Forms("财务中心").Controls("TabControl1")
         ' This opens 财务中心 on its third tab.
@@ -381,7 +381,7 @@ Partial Public Module UserCode
 
         Dim table As Foxtable.Table = Tables("统计")
         ' heji is the year's total used for each slice's share.
-        Dim heji As Integer = table.Compute("Sum(xiaoji)")
+        Dim heji As Double = table.Compute("Sum(xiaoji)")
 
         Dim chart As Foxtable.WinForm.Chart = Forms("财务中心").Controls("Chart1")
         '清空系列对象

@@ -38,7 +38,7 @@ Partial Public Module UserCode
             End If
             '设置分组
             .HGroups.AddDef("addDate", Foxtable.DateGroupEnum.Year, "年份")
-            .HGroups.AddDef("addDate", "月份")
+            .HGroups.AddDef("addDate", Foxtable.DateGroupEnum.Month, "月份")
             .VGroups.AddDef("opType")
             .VGroups.AddDef("freeName")
             '设置统计项

@@ -32,7 +32,7 @@ Public Module UserCode
 			cmbl.Value=cmbal.Value
 			cmbdn.Value=e.Row("年份")
 			' Month 3 becomes "03".
-			cmbdy.Value="0"& e.Row("月份")
+			cmbdy.Value=Format(e.Row("月份"),"00")
 			tabc.SelectedIndex=2
 
 			' The filters are set before the click so the month query runs on the copied building,

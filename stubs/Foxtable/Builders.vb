@@ -85,12 +85,12 @@ Namespace Foxtable
     End Class
 
     Friend Module GroupKeys
-        ''' <summary>The group value of a row: a date column groups by the given part, or by month when none is given after a year group.</summary>
-        Function KeyOf(r As SD.DataRow, g As GroupDef, monthDefault As Boolean) As Object
+        ''' <summary>The group value of a row: a date column groups by the given part, or by the whole date when none is given.</summary>
+        Function KeyOf(r As SD.DataRow, g As GroupDef) As Object
             Dim v = DataTable.GetValue(r, g.Column)
             If TypeOf v Is Date Then
                 Dim d = CDate(v)
-                Select Case If(g.DateGroup = DateGroupEnum.None AndAlso monthDefault, DateGroupEnum.Month, g.DateGroup)
+                Select Case g.DateGroup
                     Case DateGroupEnum.Year : Return d.Year
                     Case DateGroupEnum.Month : Return d.Month
                     Case DateGroupEnum.Day : Return d.Day
@@ -124,9 +124,8 @@ Namespace Foxtable
             Dim t As New SD.DataTable(_name)
             Dim dt As New DataTable(t)
             Dim rows = _source.Query(Filter, "")
-            Dim hasYear = False
             For Each g In HGroups.Items
-                Dim isDate = _source.Base.Columns(g.Column).DataType Is GetType(Date)
+                Dim isDate = _source.Base.Columns(g.Column).DataType Is GetType(Date) AndAlso g.DateGroup <> DateGroupEnum.None
                 t.Columns.Add(g.Caption, If(isDate, GetType(Integer), _source.Base.Columns(g.Column).DataType))
             Next
             Dim total = If(Totals.Items.Count > 0, Totals.Items(0).Column, Nothing)
@@ -146,10 +145,8 @@ Namespace Foxtable
             Dim index As New Dictionary(Of String, SD.DataRow)
             For Each r In rows
                 Dim keys As New List(Of Object)
-                hasYear = False
                 For Each g In HGroups.Items
-                    keys.Add(KeyOf(r, g, hasYear))
-                    If g.DateGroup = DateGroupEnum.Year Then hasYear = True
+                    keys.Add(KeyOf(r, g))
                 Next
                 Dim k = String.Join(ChrW(1), keys)
                 Dim target As SD.DataRow = Nothing
