@@ -41,6 +41,9 @@ Public Class FeeSettingsTests
                    Assert.True(Ui.Said("您确认重置该收费项目吗"))
                    Assert.Equal({"请选择", "请选择"}, RoomFees(b, 1, "freeName"))
                    Assert.Equal({"False", "False"}, RoomFees(b, 1, "OKfree"))
+                   ' Clearing the building box keeps the grid on the building it showed.
+                   Forms("基础设置").Controls("freeloufang").Value = ""
+                   Assert.Equal(10, g.Table.Rows.Count)
                End Sub)
     End Sub
 

@@ -34,7 +34,7 @@ Partial Public Module UserCode
         Dim jtTable As Table = Tables("基础设置_jtTable")
         Dim freeTable As Table = Tables("基础设置_FreeTable")
         Dim newSeting As String
-        Dim newFormula As String
+        Dim newFormula As String = ""
         For i As Integer = 0 To jtTable.Rows.Count - 1
             For j As Integer = 1 To 3
                 newSeting = newSeting & "-" & jtTable.Rows(i)(j)

@@ -287,7 +287,7 @@ Partial Public Module UserCode
         Dim WaterfeeTable As Foxtable.Table = Tables("Waterfee")
         Dim ChargeTable As Foxtable.Table = Tables("收费管理_ChTable")
         Dim sfzjTab As Foxtable.Table = Tables("收费管理_sfzongjiTab")
-        If ChargeTable.Rows.Count = 0 Then
+        If ChargeTable.DataTable.Select("select = 1").Count = 0 Then
             MessageBox.Show("没有可收取的费用!", "提示!")
             Return
         End If
@@ -316,8 +316,7 @@ Partial Public Module UserCode
             End If
         End With
 
-        ' Only ticked rows (select = 1) become detail lines. The empty check above counts every
-        ' row, ticked or not.
+        ' Only ticked rows (select = 1) become detail lines, as the empty check above counts.
         For Each dr As Foxtable.DataRow In ChargeTable.DataTable.Select("select = 1")
             Dim sfmx As Foxtable.Row = ChargeDetailsTable.AddNew()
             ' The detail ID is copied from the table's auto-number column.

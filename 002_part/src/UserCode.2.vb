@@ -43,6 +43,9 @@ Partial Public Module UserCode
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
         table = OO_00oOO.Tables("基础设置_FreeTable")
         dr = CType(e.Sender.SelectedItem, Foxtable.DataRow)
+        If dr Is Nothing Then
+            Exit Sub
+        End If
         ' Shows only the fee rows of the room whose name is in the title.
         table.Filter = "roomID = " & dr.Item("ID")
     End Sub

@@ -67,9 +67,9 @@ Public Module UserCode
 
         Select Case e.Col.Name
             '免费
-            Case "Price", "freeName", "senior"
+            Case "freeName", "senior"
 
-            Case "Unit", "IndSetting", "selected", "freeType", "OKfree", "chargeCycle", "sortID"
+            Case "Price", "Unit", "IndSetting", "selected", "freeType", "OKfree", "chargeCycle", "sortID"
 
                 '按表格状态设置
                 If e.Row("OKfree") = True Then
