@@ -8,17 +8,17 @@ Partial Module UserCode
         ' Each list gives pairs of column name and width. Columns left out of the list are hidden.
         Dim comb_value = e.Sender.selectedvalue
         If comb_value = "房间名字" Then
-            OO_00oOO.Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120")
+            Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120")
         ElseIf comb_value = "房间面积" Then
-            OO_00oOO.Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|fwArea|120")
+            Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|fwArea|120")
         ElseIf comb_value = "房间类型" Then
-            OO_00oOO.Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|housingType|120")
+            Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|housingType|120")
         ElseIf comb_value = "收费提醒" Then
-            OO_00oOO.Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|reminderMode|100|tiqianDay|100|IsCheck|100|IndSetting|60")
+            Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|reminderMode|100|tiqianDay|100|IsCheck|100|IndSetting|60")
         ElseIf comb_value = "收费免审" Then
-            OO_00oOO.Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|IsCheck|120")
+            Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|IsCheck|120")
         ElseIf comb_value = "物业类型" Then
-            OO_00oOO.Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|roompic|120")
+            Tables("基础设置_TablePigai").SetColVisibleWidth("fwName|120|roompic|120")
         End If
 
         Dim fang_fw As Foxtable.WinForm.TreeView = e.Form.Controls("fwTree")
@@ -28,12 +28,12 @@ Partial Module UserCode
         Select Case fang_fw.SelectedNode.Level
             Case 1 '楼房
                 If e.Sender.Value = "房间名字" Then
-                    OO_00oOO.Tables("基础设置_TablePigai").Filter = "fuID = " & fang_fw.SelectedNode.Name
+                    Tables("基础设置_TablePigai").Filter = "fuID = " & fang_fw.SelectedNode.Name
                 Else
-                    OO_00oOO.Tables("基础设置_TablePigai").Filter = "ID = " & fang_fw.SelectedNode.Name
+                    Tables("基础设置_TablePigai").Filter = "ID = " & fang_fw.SelectedNode.Name
                 End If
             Case 2 '楼层
-                OO_00oOO.Tables("基础设置_TablePigai").Filter = "fuID = " & fang_fw.SelectedNode.Name
+                Tables("基础设置_TablePigai").Filter = "fuID = " & fang_fw.SelectedNode.Name
         End Select
 
     End Sub
@@ -42,11 +42,11 @@ Partial Module UserCode
     End Sub
     Sub AXecsMAKPR3fNFptz(ByVal e As Foxtable.ControlEventArgs)
         '流水账分析
-        Dim Table_feiyong As Table = OO_00oOO.Tables("Waterfee")
-        Dim Table_mingxi As Table = OO_00oOO.Tables("ChargeDetails")
-        Dim Table_fangwu As Table = OO_00oOO.Tables("fangwuTable")
-        Dim Table_wuyeshoufei As Table = OO_00oOO.Tables("RentManagement")
-        Dim Table_zujin As Table = OO_00oOO.Tables("customerInfo")
+        Dim Table_feiyong As Table = Tables("Waterfee")
+        Dim Table_mingxi As Table = Tables("ChargeDetails")
+        Dim Table_fangwu As Table = Tables("fangwuTable")
+        Dim Table_wuyeshoufei As Table = Tables("RentManagement")
+        Dim Table_zujin As Table = Tables("customerInfo")
         Dim Drs_shoufei As New List(Of DataRow)
         Dim Drs_mingxi As New List(Of DataRow)
         Dim dr_house As DataRow
@@ -83,7 +83,7 @@ Partial Module UserCode
                 End Select
             End If
         End If
-        Dim Table_output As Table = OO_00oOO.Tables("财务中心_Table_按流水")
+        Dim Table_output As Table = Tables("财务中心_Table_按流水")
         ' Must stay paired with ResumeRedraw after the fill loop.
         Table_output.StopRedraw()
         ' The output is emptied first, so running this again replaces the ledger instead of
@@ -140,7 +140,7 @@ Partial Module UserCode
         str_jihe &= "合计"
         '格式设置
         Table_output.ResumeRedraw()
-        Dim Table_liushui As Table = OO_00oOO.Tables("财务中心_Table_按流水")
+        Dim Table_liushui As Table = Tables("财务中心_Table_按流水")
         '用分组的方式实现分组求和
         Table_liushui.SubtotalGroups.Clear()
         Table_liushui.ClearSubtotal()
@@ -165,11 +165,11 @@ Partial Module UserCode
         Table_liushui.Subtotal()
     End Sub
     Sub ARiTIrNjWmdIthXl4(ByVal e As Foxtable.ControlEventArgs)
-        e.Form.Text = OO_00oOO.Forms("基础设置").Controls("btn_sx").Text      '设置窗体名称
+        e.Form.Text = Forms("基础设置").Controls("btn_sx").Text      '设置窗体名称
 
         Dim textname As Foxtable.WinForm.TextBox = e.Form.Controls("TextName")
-        Dim fang_System As Foxtable.WinForm.TreeView = OO_00oOO.Forms("基础设置").Controls("fwTree")
-        Dim fangwutable As Foxtable.Table = OO_00oOO.Tables("fangwuTable")
+        Dim fang_System As Foxtable.WinForm.TreeView = Forms("基础设置").Controls("fwTree")
+        Dim fangwutable As Foxtable.Table = Tables("fangwuTable")
         Dim dr_fang As DataRow
         Dim node_louming, node_loufang As Foxtable.WinForm.TreeNode
         Select Case e.Form.Text
@@ -190,7 +190,7 @@ Partial Module UserCode
                 Row_add("fwName") = textname.Value
                 Row_add("levelType") = "楼房"
                 Dim num_input As Integer = 10
-                Dim Table_CS As DataTable = OO_00oOO.DataTables("CostSetting")
+                Dim Table_CS As DataTable = DataTables("CostSetting")
                 ' Each new building gets 10 CostSetting rows with senID and sortID running 1 to 10
                 ' and lfID 0. Each row's ID is copied from its auto-number column.
                 For i As Integer = 1 To num_input
@@ -222,14 +222,14 @@ Partial Module UserCode
                 Row_add("roompic") = "H_fw_"
                 Row_add("usingState") = 1
                 Row_add("addDate") = Date.Today
-                Row_add("addPeople") = OO_00oOO.User.Name
+                Row_add("addPeople") = User.Name
 
                 Row_add("remindDate") = 1
 
                 Row_add("levelType") = "楼层"
         End Select
         ' The save comes before the tree rebuild, which reads back from fangwuTable.
-        OO_00oOO.DataTables("fangwuTable").Save()
+        DataTables("fangwuTable").Save()
         fang_System.Nodes.Clear()
         fang_System.StopRedraw()
         ' The root is level 0, buildings are level 1 and floors level 2. The Level checks
@@ -261,33 +261,33 @@ Partial Module UserCode
     Sub AUesBORnX22fUyz7l(ByVal e As Foxtable.FormEventArgs)
         ' Current is only read when the table has rows. Only the current RentManagement row is
         ' rejected, while every pending customerInfo change is discarded.
-        If OO_00oOO.DataTables("RentManagement").DataRows.Count > 0 Then
-            OO_00oOO.Tables("RentManagement").Current.Reject()
+        If DataTables("RentManagement").DataRows.Count > 0 Then
+            Tables("RentManagement").Current.Reject()
         End If
-        If OO_00oOO.DataTables("customerInfo").DataRows.Count > 0 Then
-            OO_00oOO.DataTables("customerInfo").RejectChanges()
+        If DataTables("customerInfo").DataRows.Count > 0 Then
+            DataTables("customerInfo").RejectChanges()
         End If
     End Sub
     Sub AzSZJtlDWejP8qT1i(ByVal e As Foxtable.ControlEventArgs)
         ' The "全部楼房" entry is the value that the ledger treats as no building filter.
-        e.Sender.ComboList = "全部楼房|" & OO_00oOO.DataTables("fangwuTable").GetComboListString("fwName", "fuID = 0 and usingState = 1")
+        e.Sender.ComboList = "全部楼房|" & DataTables("fangwuTable").GetComboListString("fwName", "fuID = 0 and usingState = 1")
     End Sub
     Sub ALmtVrjK9mnCuyB1g(ByVal e As Foxtable.ControlEventArgs)
         Dim btn_shaixuan As Foxtable.WinForm.Button = e.Form.Controls("btn_sx")
         btn_shaixuan.PerformClick()
     End Sub
     Sub AIjCs34kN7E6gyRWU(ByVal e As Foxtable.FormEventArgs)
-        Dim Table_xq As Foxtable.Table = OO_00oOO.Tables("收费详情_xqTable")
+        Dim Table_xq As Foxtable.Table = Tables("收费详情_xqTable")
         Table_xq.ExtendLastCol = True
         Table_xq.Cols("xiaoji").GrandTotal = True
         Table_xq.GrandTotal = True
 
         ' Both tables show only the details for the current charge in 房间管理_freeTable.
-        Table_xq.Filter = "Serial = " & OO_00oOO.Tables("房间管理_freeTable").Current("Serial")
+        Table_xq.Filter = "Serial = " & Tables("房间管理_freeTable").Current("Serial")
         Table_xq = Nothing
-        Dim Table_total As Foxtable.Table = OO_00oOO.Tables("收费详情_sfzongjiTab")
+        Dim Table_total As Foxtable.Table = Tables("收费详情_sfzongjiTab")
         Table_total.ExtendLastCol = True
-        Table_total.Filter = "Serial = " & OO_00oOO.Tables("房间管理_freeTable").Current("Serial")
+        Table_total.Filter = "Serial = " & Tables("房间管理_freeTable").Current("Serial")
         ' When Houston is true, the remark and save controls are disabled. Houston = 1 is also the
         ' condition for a row to appear in the ledger.
         If Table_total.Current("Houston") = True Then
@@ -302,7 +302,7 @@ Partial Module UserCode
         Table_total = Nothing
     End Sub
     Sub AGuge7QU0FZjtsnUg(ByVal e As Foxtable.ControlEventArgs)
-        Dim Table_output As Table = OO_00oOO.Tables("财务中心_Table_shenhe")
+        Dim Table_output As Table = Tables("财务中心_Table_shenhe")
         Table_output.Position -= 1
         Table_output = Nothing
         Dim btn_tianshuju As Foxtable.WinForm.Button = e.Form.Controls("填数据")
@@ -314,8 +314,8 @@ Partial Module UserCode
     Sub ApsXDafnzlb0j549z(ByVal e As Foxtable.TreeViewEventArgs)
         ' The root's Name is "我的楼房", not an ID, so it is not looked up.
         If e.Node.Level <> 0 Then
-            Dim dr_fang As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & e.Node.Name)
-            Dim fangwutable = OO_00oOO.Tables("fangwuTable")
+            Dim dr_fang As DataRow = DataTables("fangwuTable").Find("ID = " & e.Node.Name)
+            Dim fangwutable = Tables("fangwuTable")
 
             Dim fangwutable_index = fangwutable.FindRow(dr_fang)
             fangwutable.Position = fangwutable_index
@@ -330,12 +330,12 @@ Partial Module UserCode
             Case 1 '楼层批改
                 If e.Sender.SelectedNode.Level = 1 Then
                     If comb_pigai.Value = "房间名字" Then
-                        OO_00oOO.Tables("基础设置_TablePigai").Filter = "fuID = " & e.Sender.SelectedNode.Name
+                        Tables("基础设置_TablePigai").Filter = "fuID = " & e.Sender.SelectedNode.Name
                     Else
-                        OO_00oOO.Tables("基础设置_TablePigai").Filter = "ID = " & e.Sender.SelectedNode.Name
+                        Tables("基础设置_TablePigai").Filter = "ID = " & e.Sender.SelectedNode.Name
                     End If
                 ElseIf e.Sender.SelectedNode.Level = 2 Then
-                    OO_00oOO.Tables("基础设置_TablePigai").Filter = "fuID = " & e.Sender.SelectedNode.Name
+                    Tables("基础设置_TablePigai").Filter = "fuID = " & e.Sender.SelectedNode.Name
 
                 End If
 

@@ -4,7 +4,7 @@ Imports Foxtable
 Partial Public Module UserCode
 
     Public Sub APqo4cxWPBFqSWMPm(ByVal e As Foxtable.ControlEventArgs)
-        Dim dt As Foxtable.DataTable = OO_00oOO.DataTables("fangwuTable")
+        Dim dt As Foxtable.DataTable = DataTables("fangwuTable")
         Dim selectedFloorDr As Foxtable.DataRow
         Dim RoomStr As String
         Dim Roomrows As New List(Of Foxtable.DataRow)
@@ -164,7 +164,7 @@ Partial Public Module UserCode
         Dim dt As Foxtable.Table
         Dim btn As Foxtable.WinForm.Button
 
-        dt = Foxtable.OO_00oOO.Tables("财务中心_Table_shenhe")
+        dt = Foxtable.Tables("财务中心_Table_shenhe")
         ' This steps back one audit record, then the button refills the form from the new current
         ' record.
         dt.Position = dt.Position - 1
@@ -175,23 +175,23 @@ Partial Public Module UserCode
 
     Public Sub A6ilnUoklLPMGrpcI(ByVal e As Foxtable.ControlEventArgs)
         ' Unsaved fee and charge edits are discarded before closing, so they are not saved later.
-        OO_00oOO.DataTables("ChargeDetails").RejectChanges()
-        OO_00oOO.DataTables("Waterfee").RejectChanges()
+        DataTables("ChargeDetails").RejectChanges()
+        DataTables("Waterfee").RejectChanges()
         e.Form.Close()
     End Sub
 
     Public Sub AL4RTHHs4XTzMB6LU(ByVal e As Foxtable.ControlEventArgs)
-        Foxtable.OO_00oOO.Forms("打印合同").Open(Int32.MaxValue, Int32.MaxValue)
+        Foxtable.Forms("打印合同").Open(Int32.MaxValue, Int32.MaxValue)
     End Sub
 
     Public Sub AJjoTfNsIbaFQX8AS(ByVal e As Foxtable.FormEventArgs)
         ' Only the current rent row is rejected, but every unsaved customerInfo change is
         ' rejected.
-        If Foxtable.OO_00oOO.DataTables("RentManagement").DataRows.Count > 0 Then
-            Foxtable.OO_00oOO.Tables("RentManagement").Current.Reject()
+        If Foxtable.DataTables("RentManagement").DataRows.Count > 0 Then
+            Foxtable.Tables("RentManagement").Current.Reject()
         End If
-        If Foxtable.OO_00oOO.DataTables("customerInfo").DataRows.Count > 0 Then
-            Foxtable.OO_00oOO.DataTables("customerInfo").RejectChanges()
+        If Foxtable.DataTables("customerInfo").DataRows.Count > 0 Then
+            Foxtable.DataTables("customerInfo").RejectChanges()
         End If
 
     End Sub
@@ -199,7 +199,7 @@ Partial Public Module UserCode
     Public Sub ACfyVkfJYmkkwEjtt(ByVal e As Foxtable.StripItemEventArgs)
         Select Case e.StripItem.Text
             Case "订房管理"
-                Foxtable.OO_00oOO.Forms("合同管理").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("合同管理").Open(Int32.MaxValue, Int32.MaxValue)
 
             Case ""
 
@@ -208,27 +208,27 @@ Partial Public Module UserCode
 
 
             Case "收费记账"
-                Foxtable.OO_00oOO.Forms("收费记账").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("收费记账").Open(Int32.MaxValue, Int32.MaxValue)
 
             Case "退费记账"
-                Foxtable.OO_00oOO.Forms("退费记账").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("退费记账").Open(Int32.MaxValue, Int32.MaxValue)
             Case "费用设置"
-                Foxtable.OO_00oOO.Forms("费用设置").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("费用设置").Open(Int32.MaxValue, Int32.MaxValue)
             Case "房间信息"
-                Foxtable.OO_00oOO.Forms("编辑房间").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("编辑房间").Open(Int32.MaxValue, Int32.MaxValue)
             Case "文件柜"
-                Foxtable.OO_00oOO.Forms("文件柜").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("文件柜").Open(Int32.MaxValue, Int32.MaxValue)
             Case "标记备注"
-                Foxtable.OO_00oOO.Forms("标记备注").Open(Int32.MaxValue, Int32.MaxValue)
+                Foxtable.Forms("标记备注").Open(Int32.MaxValue, Int32.MaxValue)
         End Select
     End Sub
 
     Public Sub AEs1lpl981iuFxyeR(ByVal e As Foxtable.ControlEventArgs)
-        Foxtable.OO_00oOO.Forms("抄表调整").Close()
+        Foxtable.Forms("抄表调整").Close()
     End Sub
 
     Public Sub AyhvWauaJm23ESe95(ByVal e As Foxtable.ControlEventArgs)
-        Foxtable.OO_00oOO.Forms("押金A4打印").Open(Int32.MaxValue, Int32.MaxValue)
+        Foxtable.Forms("押金A4打印").Open(Int32.MaxValue, Int32.MaxValue)
     End Sub
 
     Public Sub Acakh7Wnd3LX4PFLX(ByVal e As Foxtable.ControlEventArgs)
@@ -253,12 +253,12 @@ Partial Public Module UserCode
         Dim tabSFz As Foxtable.Table
         Dim row As Foxtable.Row
 
-        tabfw = OO_00oOO.Tables("fangwuTable")
-        tabRent = OO_00oOO.Tables("RentManagement")
-        tabChDetail = OO_00oOO.Tables("ChargeDetails")
-        tabWater = OO_00oOO.Tables("Waterfee")
-        tabSF = OO_00oOO.Tables("收费管理_tfTable")
-        tabSFz = OO_00oOO.Tables("收费管理_tfzongjiTab")
+        tabfw = Tables("fangwuTable")
+        tabRent = Tables("RentManagement")
+        tabChDetail = Tables("ChargeDetails")
+        tabWater = Tables("Waterfee")
+        tabSF = Tables("收费管理_tfTable")
+        tabSFz = Tables("收费管理_tfzongjiTab")
 
         ' Without any fee lines there is nothing to refund, so no rows are written.
         If tabSF.Rows.Count = 0 Then
@@ -327,7 +327,7 @@ Partial Public Module UserCode
 
         Dim Btn_State_Check As Foxtable.WinForm.Button
 
-        Btn_State_Check = OO_00oOO.Forms("日常管理").Controls("Btn_状态检查")
+        Btn_State_Check = Forms("日常管理").Controls("Btn_状态检查")
         ' Clicking the status-check button refreshes the daily-management view after the refund.
         Btn_State_Check.PerformClick()
         MessageBox.Show("退费成功!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -339,8 +339,8 @@ Partial Public Module UserCode
         Dim tabSheBei, tabFangwu As Foxtable.Table
         Dim rowSheBei As Foxtable.Row
 
-        tabSheBei = OO_00oOO.Tables("shebei")
-        tabFangwu = OO_00oOO.Tables("fangwuTable")
+        tabSheBei = Tables("shebei")
+        tabFangwu = Tables("fangwuTable")
 
         rowSheBei = tabSheBei.AddNew
         ' The ID is copied from the table's auto-number column.
@@ -357,11 +357,11 @@ Partial Public Module UserCode
     Public Sub ArrpCov4m4MK3DMax(ByVal e As Foxtable.ControlEventArgs)
         Dim tabWater, tabFangwu, tabRent As Foxtable.Table
 
-        tabWater = OO_00oOO.Tables("Waterfee")
-        tabFangwu = OO_00oOO.Tables("fangwuTable")
-        tabRent = OO_00oOO.Tables("RentManagement")
+        tabWater = Tables("Waterfee")
+        tabFangwu = Tables("fangwuTable")
+        tabRent = Tables("RentManagement")
 
-        With OO_00oOO.Tables("收费管理_tfTable")
+        With Tables("收费管理_tfTable")
             .AddNew()
             .Current.Item("freeName") = "请选择费用."
             .Current.Item("Unit") = "元"
@@ -374,17 +374,17 @@ Partial Public Module UserCode
             .Cols("xiaoji").GrandTotal = True
         End With
 
-        If OO_00oOO.Tables("收费管理_tfTable").Rows.Count > 0 Then
+        If Tables("收费管理_tfTable").Rows.Count > 0 Then
 
-            With OO_00oOO.Tables("收费管理_tfzongjiTab")
+            With Tables("收费管理_tfzongjiTab")
                 ' The serial is the current time to the second in 14 digits, so it is unique only
                 ' per second.
                 .Current.Item("Serial") = Format(Now, "yyyyMMddHHmmss")
                 .Current.Item("payDate") = Date.Today
                 .Current.Item("payment") = "现金"
                 ' Receivable and paid both start as the sum of all fee-line subtotals.
-                .Current.Item("Receivable") = OO_00oOO.Tables("收费管理_tfTable").Compute("sum(xiaoji)")
-                .Current.Item("paid") = OO_00oOO.Tables("收费管理_tfTable").Compute("sum(xiaoji)")
+                .Current.Item("Receivable") = Tables("收费管理_tfTable").Compute("sum(xiaoji)")
+                .Current.Item("paid") = Tables("收费管理_tfTable").Compute("sum(xiaoji)")
                 ' Because both sides come from the same sum, Arrears starts at 0 until paid is
                 ' edited.
                 .Current.Item("Arrears") = .Current.Item("Receivable") - .Current.Item("paid")

@@ -8,7 +8,7 @@ Partial Public Module UserCode
     ''' </summary>
     Sub AjFXeBqtN5RkS5OqW(ByVal e As Foxtable.ControlEventArgs)
         Dim treeNode As Foxtable.WinForm.TreeNode, dr As Foxtable.DataRow, dr1 As Foxtable.DataRow, dr2 As Foxtable.DataRow, table As Foxtable.Table
-        table = OO_00oOO.Tables("fangwuTable")
+        table = Tables("fangwuTable")
         Dim treeView As Foxtable.WinForm.TreeView
         treeView = CType(e.Form.Controls("TreeView_房间流水"), Foxtable.WinForm.TreeView)
         '先清除原有项
@@ -41,7 +41,7 @@ Partial Public Module UserCode
     Sub Acsq4O7cMqcugizsR(ByVal e As Foxtable.ControlEventArgs)
         e.Form.Controls("Lab_房间标题").Text = "当前设置的是: 【" & e.Sender.Value & " 】 所有房间的费用项目"
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
-        table = OO_00oOO.Tables("基础设置_FreeTable")
+        table = Tables("基础设置_FreeTable")
         dr = CType(e.Sender.SelectedItem, Foxtable.DataRow)
         If dr Is Nothing Then
             Exit Sub
@@ -51,10 +51,10 @@ Partial Public Module UserCode
     End Sub
     Sub AVS78vX5qRDEpGEGZ(ByVal e As Foxtable.FormattingEventArgs)
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
-        table = OO_00oOO.Tables("CostSetting")
+        table = Tables("CostSetting")
         ' Shows the deposit price and unit of the current room. With no deposit row the cell text
         ' is left unchanged.
-        dr = table.DataTable.Find("roomID = " & OO_00oOO.Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
+        dr = table.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
         If dr Is Nothing Then
             Exit Sub
         End If

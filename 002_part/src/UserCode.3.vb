@@ -22,7 +22,7 @@ Partial Public Module UserCode
             e.Sender.Value = 30
         End If
         Dim Table As Table, Row As Row
-        Table = OO_00oOO.Tables("新增楼房_Table1")
+        Table = Tables("新增楼房_Table1")
         ' The floor list is rebuilt from scratch, one row per floor, so 3 gives 第 1 层, 第 2 层 and 第
         ' 3 层.
         Table.DataTable.DeleteFor("") '删除所有内容
@@ -42,21 +42,21 @@ Partial Public Module UserCode
         End If
     End Sub
     Sub AuTa1omFGbcALR56F(ByVal e As Foxtable.ControlEventArgs)
-        Dim p = OO_00oOO.DataTables("CostSetting")
+        Dim p = DataTables("CostSetting")
         ' Meter reading opens only when at least one usage, tiered or capped fee exists. The main
         ' table is switched before the forms open.
         If p.Find("freeType = '用量计费' or freeType = '阶梯计费' or freeType = '限额计费'") IsNot Nothing Then
-            OO_00oOO.MainTable = OO_00oOO.Tables("fangwuTable")
-            OO_00oOO.Forms("日常管理").Open()
-            OO_00oOO.Forms("水电抄表").Open()
+            MainTable = Tables("fangwuTable")
+            Forms("日常管理").Open()
+            Forms("水电抄表").Open()
         Else
             MessageBox.Show("您还没有设置水电表,请在费用设置处设置.", "提示")
         End If
     End Sub
     Sub AkoNcpPvByRrFmKZp(ByVal e As Foxtable.FormattingEventArgs)
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
-        table = OO_00oOO.Tables("CostSetting")
-        dr = table.DataTable.Find("roomID = " & OO_00oOO.Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
+        table = Tables("CostSetting")
+        dr = table.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
         If dr Is Nothing Then
             Exit Sub
         End If

@@ -4,8 +4,8 @@ Imports Foxtable.Design
 Partial Public Module UserCode
     Sub AOikjLZgfMHODnEdh(ByVal e As Foxtable.FormattingEventArgs)
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
-        table = OO_00oOO.Tables("CostSetting")
-        dr = table.DataTable.Find("roomID = " & OO_00oOO.Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
+        table = Tables("CostSetting")
+        dr = table.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
         If dr Is Nothing Then
             Exit Sub
         End If
@@ -16,7 +16,7 @@ Partial Public Module UserCode
     ''' </summary>
     Sub Aw9OMIwGuc7bXsZIC(ByVal e As Foxtable.FormEventArgs)
         Dim Table As Foxtable.Table
-        Table = OO_00oOO.Tables("收费备注_Table1")
+        Table = Tables("收费备注_Table1")
         Table.Filter = "paraType = '收费备注'"
         Table.SetColVisibleWidth("paraName|100|paraValue|300")
         Table.ExtendLastCol = True
@@ -27,10 +27,10 @@ Partial Public Module UserCode
         ' Only a confirmed pick is copied: the name goes to the box and the text to Text_sfbz.
         If e.Selected Then
             Dim Table As Foxtable.Table
-            Table = OO_00oOO.Tables("收费备注_Table1")
+            Table = Tables("收费备注_Table1")
             If Table.Current IsNot Nothing Then
                 e.Form.DropDownBox.Value = Table.Current("paraName")
-                OO_00oOO.Forms("收费管理").Controls("Text_sfbz").Value = Table.Current("paraValue")
+                Forms("收费管理").Controls("Text_sfbz").Value = Table.Current("paraValue")
             End If
             ' The value is committed through the drop table when there is one, otherwise straight
             ' from the box.

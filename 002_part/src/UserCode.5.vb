@@ -12,9 +12,9 @@ Partial Public Module UserCode
         yearBox = CType(e.Form.Controls("Comb_annf"), Foxtable.WinForm.ComboBox)
         ' This row is read only when a single building is chosen, and it is matched by building
         ' name.
-        Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("fangwuTable").Find("fwName = '" & Replace(louBox.Value, "'", "''") & "' and fuID = 0")
+        Dim dr As Foxtable.DataRow = DataTables("fangwuTable").Find("fwName = '" & Replace(louBox.Value, "'", "''") & "' and fuID = 0")
         '定义CrossTableBuilder对象
-        ctb1 = New Foxtable.CrossTableBuilder("统计表3", OO_00oOO.DataTables("ChargeDetails")) '定义交叉表
+        ctb1 = New Foxtable.CrossTableBuilder("统计表3", DataTables("ChargeDetails")) '定义交叉表
         With ctb1
             '设置结果表筛选条件
             If yearBox.Value = "全部年份" Then
@@ -52,7 +52,7 @@ Partial Public Module UserCode
         End With
 
         Dim table As Foxtable.Table
-        table = OO_00oOO.Tables("财务中心_Table_annian")
+        table = Tables("财务中心_Table_annian")
         table.TreeVisible = True
         ' GroupAboveData is set before the data source is assigned.
         table.GroupAboveData = CBool(e.Form.Controls("IsAbove_按年统计").Checked)

@@ -12,8 +12,8 @@ Partial Public Module UserCode
             Exit Sub
         End If
         Dim para As Foxtable.DataTable, pInfo As Foxtable.PrintInfo
-        para = OO_00oOO.DataTables("parameter")
-        pInfo = OO_00oOO.Tables("水电抄表_chaobiaoTable").PrintInfo
+        para = DataTables("parameter")
+        pInfo = Tables("水电抄表_chaobiaoTable").PrintInfo
         ' The title is the 'Heading' parameter with the building in brackets. The subtitle is the
         ' current year and month with the Listyb value, for example 2024年05月  plus that value and
         ' 抄表记录.
@@ -29,12 +29,12 @@ Partial Public Module UserCode
         pInfo.TopMargin = 10
         pInfo.BottomMargin = 10
         pInfo = Nothing
-        OO_00oOO.Tables("水电抄表_chaobiaoTable").Print(True)
+        Tables("水电抄表_chaobiaoTable").Print(True)
     End Sub
     Sub AdOfe5s4nJ7PB3UZ9(ByVal e As Foxtable.FormattingEventArgs)
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
-        table = OO_00oOO.Tables("CostSetting")
-        dr = table.DataTable.Find("roomID = " & OO_00oOO.Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
+        table = Tables("CostSetting")
+        dr = table.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID") & "and freeName = '押金'")
         If dr Is Nothing Then
             Exit Sub
         End If

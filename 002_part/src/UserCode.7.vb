@@ -4,7 +4,7 @@ Partial Public Module UserCode
     Sub ANKPckIVWMWNoOJk5(ByVal e As Foxtable.ControlEventArgs)
         Dim proc As Foxtable.Process
         ' Opens doc.doc with the program associated with it on this machine.
-        Dim docPath As String = OO_00oOO.ProjectPath & "soure\doc.doc"
+        Dim docPath As String = ProjectPath & "soure\doc.doc"
         proc = New Foxtable.Process()
         proc.File = docPath
         proc.Start()
@@ -23,10 +23,10 @@ Partial Public Module UserCode
 
         Dim Path1 As String '获取word存放的路径
         Dim path2 As String '获取linshi文件存放路径
-        path1 = OO_00oOO.ProjectPath & "soure\hetong1.html"
-        Path2 = OO_00oOO.ProjectPath & "soure\doc.doc"
+        path1 = ProjectPath & "soure\hetong1.html"
+        Path2 = ProjectPath & "soure\doc.doc"
         Dim html As String
-        html = OO_00oOO.FileSys.ReadAllText(path1)
+        html = FileSys.ReadAllText(path1)
         Dim jj, kk As Integer
         kk = html.IndexOf("ziti =")
         jj = html.IndexOf("// =")
@@ -41,10 +41,10 @@ Partial Public Module UserCode
         ' ziti = "微软雅黑".
         html = html.Replace(html, "ziti = """ & a1 & """ ")
 
-        OO_00oOO.FileSys.WriteAllText(path1, p1 & html & p2, False, System.Text.Encoding.UTF8)
+        FileSys.WriteAllText(path1, p1 & html & p2, False, System.Text.Encoding.UTF8)
         ' doc.doc gets the same HTML text in UTF-8, so the opened or printed contract matches the
         ' preview.
-        OO_00oOO.FileSys.WriteAllText(Path2, p1 & html & p2, False, System.Text.Encoding.UTF8)
+        FileSys.WriteAllText(Path2, p1 & html & p2, False, System.Text.Encoding.UTF8)
         friendWeb.Address = path1
         Dim fontPicker1 As Foxtable.WinForm.FontPicker
         fontPicker1 = CType(e.Form.Controls("FontPicker1"), Foxtable.WinForm.FontPicker)
@@ -66,10 +66,10 @@ Partial Public Module UserCode
 
         Dim Path1 As String '获取word存放的路径
         Dim path2 As String '获取linshi文件存放路径
-        path1 = OO_00oOO.ProjectPath & "soure\hetong1.html"
-        Path2 = OO_00oOO.ProjectPath & "soure\doc.doc"
+        path1 = ProjectPath & "soure\hetong1.html"
+        Path2 = ProjectPath & "soure\doc.doc"
         Dim html As String
-        html = OO_00oOO.FileSys.ReadAllText(path1)
+        html = FileSys.ReadAllText(path1)
         Dim jj, kk As Integer
         kk = html.IndexOf("ziti =")
         jj = html.IndexOf("// =")
@@ -80,8 +80,8 @@ Partial Public Module UserCode
         Dim a1 As String = e.Sender.Value
         html = html.Replace(html, "ziti = """ & a1 & """ ")
 
-        OO_00oOO.FileSys.WriteAllText(path1, p1 & html & p2, False, System.Text.Encoding.UTF8)
-        OO_00oOO.FileSys.WriteAllText(Path2, p1 & html & p2, False, System.Text.Encoding.UTF8)
+        FileSys.WriteAllText(path1, p1 & html & p2, False, System.Text.Encoding.UTF8)
+        FileSys.WriteAllText(Path2, p1 & html & p2, False, System.Text.Encoding.UTF8)
         friendWeb.Address = path1
 
     End Sub

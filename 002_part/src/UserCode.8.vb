@@ -5,16 +5,16 @@ Imports Foxtable.Design
 Partial Public Module UserCode
     Sub A11mdfqAjwi9hGEOb(ByVal e As Foxtable.FormEventArgs)
         Dim tree As Foxtable.WinForm.TreeView
-        tree = CType(OO_00oOO.Forms("基础设置").Controls("fwTree"), Foxtable.WinForm.TreeView)
+        tree = CType(Forms("基础设置").Controls("fwTree"), Foxtable.WinForm.TreeView)
         Dim lv As Foxtable.WinForm.ListView
-        lv = CType(OO_00oOO.Forms("基础设置").Controls("fwLvw"), Foxtable.WinForm.ListView)
+        lv = CType(Forms("基础设置").Controls("fwLvw"), Foxtable.WinForm.ListView)
         Dim louCB As Foxtable.WinForm.TextBox, fangCB As Foxtable.WinForm.TextBox
         louCB = CType(e.Form.Controls("lfName"), Foxtable.WinForm.TextBox)
         fangCB = CType(e.Form.Controls("lcName"), Foxtable.WinForm.TextBox)
         Dim btn_sx As Foxtable.WinForm.Button
-        btn_sx = CType(OO_00oOO.Forms("基础设置").Controls("btn_sx"), Foxtable.WinForm.Button)
+        btn_sx = CType(Forms("基础设置").Controls("btn_sx"), Foxtable.WinForm.Button)
         Dim table As Foxtable.Table
-        table = OO_00oOO.Tables("fangwuTable")
+        table = Tables("fangwuTable")
         ' The button text on 基础设置 decides whether this form adds or edits a room.
         If btn_sx.Text = "新增房间" Then
             e.Form.Text = "新增房间"
@@ -32,7 +32,7 @@ Partial Public Module UserCode
             row("levelType") = "房间"
             Dim n As Integer, dt As Foxtable.DataTable, dr As Foxtable.DataRow
             n = 10 '费用行数
-            dt = OO_00oOO.DataTables("CostSetting")
+            dt = DataTables("CostSetting")
             ' Each new room gets ten blank fee rows, with senID and sortID running 1 to 10. Each
             ' ID is likewise copied from its auto-number column.
             For i As Integer = 1 To n
@@ -63,7 +63,7 @@ Partial Public Module UserCode
     Sub A0vEVXxzyRcM3F6hF(ByVal e As Foxtable.FormEventArgs)
         ' Drops every unsaved change in both tables, including a room and its ten fee rows added
         ' on open.
-        OO_00oOO.DataTables("fangwuTable").RejectChanges()
-        OO_00oOO.DataTables("CostSetting").RejectChanges()
+        DataTables("fangwuTable").RejectChanges()
+        DataTables("CostSetting").RejectChanges()
     End Sub
 End Module

@@ -1,10 +1,10 @@
 ' Stand-in for the Foxtable host: the global names the project's code uses unqualified
 ' (Tables, DataTables, Forms, MainTable, ProjectPath, ...). Module members are promoted to the
-' Foxtable namespace, so Tables(...), OO_00oOO.Tables(...) and Foxtable.Tables(...) all resolve.
+' Foxtable namespace, so Tables(...) and Foxtable.Tables(...) both resolve.
 
 Namespace Foxtable
 
-    Public Module OO_00oOO
+    Public Module Globals
 
         Public ReadOnly Property Tables As TableCollection
             Get
