@@ -6,7 +6,6 @@ Imports Foxtable.Font
 Imports Foxtable.Chart
 Imports Foxtable.Extensions
 Imports Foxtable.Controls
-Imports Foxtable.BaseController.TW9UtSHjz
 Imports System.Drawing
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
