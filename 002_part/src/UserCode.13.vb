@@ -272,7 +272,7 @@ Partial Public Module UserCode
                 linkLabel.Text = "在【我的楼房】下添加楼房"
             Case "新增楼层"
                 ' The floor is added under the node currently selected in fwTree.
-                linkLabel.Text = "在【 " & CType(fwTree.SelectedNode, CustomTreeNodeProperty).Text & " 】添加楼层"
+                linkLabel.Text = "在【 " & fwTree.SelectedNode.Text & " 】添加楼层"
         End Select
     End Sub
 

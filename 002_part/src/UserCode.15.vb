@@ -37,7 +37,7 @@ Partial Public Module UserCode
                 If dr = Windows.Forms.DialogResult.Yes Then
                     ' A building cannot be deleted while any floor in use still names it as parent
                     ' (fuID), so its floors must be deleted first.
-                    Dim tempRow As Foxtable.DataRow = fangwuTable.DataTable.Find("fuID  = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name & " and usingState = 1")
+                    Dim tempRow As Foxtable.DataRow = fangwuTable.DataTable.Find("fuID  = " & fwTree.SelectedNode.Name & " and usingState = 1")
                     If tempRow IsNot Nothing Then
                         MessageBox.Show("楼房下有楼层,不允许删除楼房,请先删除楼层!", "提示")
                         Exit Sub
@@ -45,10 +45,10 @@ Partial Public Module UserCode
 
                     ' Rows are not removed here; they are marked usingState False. The building
                     ' list filters on usingState = 1, so this hides the building.
-                    fangwuTable.DataTable.ReplaceFor("usingState", False, "ID = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name)
+                    fangwuTable.DataTable.ReplaceFor("usingState", False, "ID = " & fwTree.SelectedNode.Name)
                     ' This also marks every row whose louID is this building, so rooms left under
                     ' it are hidden too.
-                    fangwuTable.DataTable.ReplaceFor("usingState", False, "louID = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name)
+                    fangwuTable.DataTable.ReplaceFor("usingState", False, "louID = " & fwTree.SelectedNode.Name)
 
                     fwTree.SelectedNode.Delete()
                     MessageBox.Show("删除成功!", "提示")
@@ -63,15 +63,15 @@ Partial Public Module UserCode
                 If dr = Windows.Forms.DialogResult.Yes Then
                     ' Same parent check as for buildings: a floor with any room under it (fuID)
                     ' cannot be deleted.
-                    Dim tempRow As Foxtable.DataRow = fangwuTable.DataTable.Find("fuID  = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name)
+                    Dim tempRow As Foxtable.DataRow = fangwuTable.DataTable.Find("fuID  = " & fwTree.SelectedNode.Name)
                     If tempRow IsNot Nothing Then
                         MessageBox.Show("楼层下有房间,不允许删除楼层,请先删除房间!", "提示")
                         Exit Sub
                     End If
 
-                    fangwuTable.DataTable.ReplaceFor("usingState", False, "ID = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name)
+                    fangwuTable.DataTable.ReplaceFor("usingState", False, "ID = " & fwTree.SelectedNode.Name)
                     ' This hides the floor's rooms as well, through usingState.
-                    fangwuTable.DataTable.ReplaceFor("usingState", False, "fuID = " & CType(fwTree.SelectedNode, Foxtable.CustomTreeNodeProperty).Name)
+                    fangwuTable.DataTable.ReplaceFor("usingState", False, "fuID = " & fwTree.SelectedNode.Name)
 
                     fwTree.SelectedNode.Delete()
                     MessageBox.Show("删除成功!", "提示")
@@ -219,7 +219,7 @@ Partial Public Module UserCode
 
         ' This 30-dash line separates the tooltip sections.
         Dim s As String = New String("-", 30)
-        tool &= CType(e, Foxtable.ControlEventArgs).Form.Controls("fwLouFang").Value & " - "
+        tool &= e.Form.Controls("fwLouFang").Value & " - "
         tool &= row.Group & " - "
         tool &= dr("fwName") & vbCrLf
         If dr("rentalState") = True Then

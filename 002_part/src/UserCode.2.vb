@@ -10,7 +10,7 @@ Partial Public Module UserCode
         Dim treeNode As Foxtable.WinForm.TreeNode, dr As Foxtable.DataRow, dr1 As Foxtable.DataRow, dr2 As Foxtable.DataRow, table As Foxtable.Table
         table = Tables("fangwuTable")
         Dim treeView As Foxtable.WinForm.TreeView
-        treeView = CType(e.Form.Controls("TreeView_房间流水"), Foxtable.WinForm.TreeView)
+        treeView = e.Form.Controls("TreeView_房间流水")
         '先清除原有项
         treeView.Nodes.Clear()
         '在根节点中添加一个项目
@@ -19,7 +19,7 @@ Partial Public Module UserCode
         If table.DataTable.DataRows.Count = 0 Then Exit Sub
         ' The tree is cleared and the root added before these exits, so an empty table or no
         ' selection leaves only the root.
-        dr = CType(e.Sender.SelectedItem, Foxtable.DataRow)
+        dr = e.Sender.SelectedItem
         If dr Is Nothing Then
             Exit Sub
         End If
@@ -42,7 +42,7 @@ Partial Public Module UserCode
         e.Form.Controls("Lab_房间标题").Text = "当前设置的是: 【" & e.Sender.Value & " 】 所有房间的费用项目"
         Dim table As Foxtable.Table, dr As Foxtable.DataRow
         table = Tables("基础设置_FreeTable")
-        dr = CType(e.Sender.SelectedItem, Foxtable.DataRow)
+        dr = e.Sender.SelectedItem
         If dr Is Nothing Then
             Exit Sub
         End If

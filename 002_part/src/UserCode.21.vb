@@ -22,9 +22,9 @@ Partial Public Module UserCode
                 ' Level 1 lists the buildings whose fuID is the node name. Level 2 lists the
                 ' single building with that ID. Level 0 leaves rows empty, so the view ends up
                 ' blank.
-                rows = dt.Select("[fuID] = " & CType(trv.SelectedNode, CustomTreeNodeProperty).Name)
+                rows = dt.Select("[fuID] = " & trv.SelectedNode.Name)
             Case 2
-                rows = dt.Select("[ID] = " & CType(trv.SelectedNode, CustomTreeNodeProperty).Name)
+                rows = dt.Select("[ID] = " & trv.SelectedNode.Name)
         End Select
 
 
@@ -266,7 +266,7 @@ Partial Public Module UserCode
         Dim pg As String
         Dim bt As Foxtable.WinForm.Button
         Dim dm As Foxtable.DataTable
-        DirectCast(Tables("基础设置_FreeTable"), Foxtable.Table).ExtendLastCol = True
+        Tables("基础设置_FreeTable").ExtendLastCol = True
         Dim cbx As Foxtable.WinForm.ComboBox
         Dim dy As Foxtable.Table = Tables("基础设置_dayinTable")
 
@@ -347,7 +347,7 @@ Partial Public Module UserCode
                 For i As Integer = startyear To lastyear
                     ' Each year is added with a leading "|", which is trimmed afterwards. First
                     ' and last years two apart give three entries.
-                    yearstring = yearstring & "|" & Convert.ToInt64(i)
+                    yearstring = yearstring & "|" & i
 
                 Next
                 e.Sender.ComboList = yearstring.Trim("|")

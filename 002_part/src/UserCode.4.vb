@@ -37,7 +37,7 @@ Partial Public Module UserCode
             If e.Form.DropTable IsNot Nothing Then
                 e.Form.DropTable.FinishEditing()
             Else
-                CType(e.Form.DropDownBox, Foxtable.WinForm.Control).WriteValue()
+                e.Form.DropDownBox.WriteValue()
             End If
         End If
     End Sub

@@ -8,8 +8,8 @@ Partial Public Module UserCode
     ''' </summary>
     Sub AyxM5z4ivLNUNnH3W(ByVal e As Foxtable.ControlEventArgs)
         Dim louBox As Foxtable.WinForm.ComboBox, yearBox As Foxtable.WinForm.ComboBox, ctb1 As Foxtable.CrossTableBuilder
-        louBox = CType(e.Form.Controls("Comb_anlf"), Foxtable.WinForm.ComboBox)
-        yearBox = CType(e.Form.Controls("Comb_annf"), Foxtable.WinForm.ComboBox)
+        louBox = e.Form.Controls("Comb_anlf")
+        yearBox = e.Form.Controls("Comb_annf")
         ' This row is read only when a single building is chosen, and it is matched by building
         ' name.
         Dim dr As Foxtable.DataRow = DataTables("fangwuTable").Find("fwName = '" & Replace(louBox.Value, "'", "''") & "' and fuID = 0")
@@ -55,7 +55,7 @@ Partial Public Module UserCode
         table = Tables("财务中心_Table_annian")
         table.TreeVisible = True
         ' GroupAboveData is set before the data source is assigned.
-        table.GroupAboveData = CBool(e.Form.Controls("IsAbove_按年统计").Checked)
+        table.GroupAboveData = e.Form.Controls("IsAbove_按年统计").Checked
         table.DataSource = ctb1.BuildDataSource()
         table.MergeMode = Foxtable.MergeModeEnum.Standard
         '设置

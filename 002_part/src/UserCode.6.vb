@@ -5,7 +5,7 @@ Imports Foxtable.Design
 Partial Public Module UserCode
     Sub ALMddQg23VJnh4jki(ByVal e As Foxtable.ControlEventArgs)
         Dim louCB As Foxtable.WinForm.ComboBox
-        louCB = CType(e.Form.Controls("cbloufang"), Foxtable.WinForm.ComboBox)
+        louCB = e.Form.Controls("cbloufang")
         ' The placeholder text means no building is chosen, and there is nothing to print.
         If louCB.Value = "请选择楼房" Then
             MessageBox.Show("请选择您要打印表格的楼房!", "提示")

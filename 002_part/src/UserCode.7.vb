@@ -19,7 +19,7 @@ Partial Public Module UserCode
     ''' </summary>
     Sub A1R4y3g6kvqSP7Xl4(ByVal e As Foxtable.ControlEventArgs)
         Dim friendWeb As Foxtable.WinForm.WebBrowser
-        friendWeb = CType(e.Form.Controls("WebBrowser1"), Foxtable.WinForm.WebBrowser)
+        friendWeb = e.Form.Controls("WebBrowser1")
 
         Dim Path1 As String '获取word存放的路径
         Dim path2 As String '获取linshi文件存放路径
@@ -47,13 +47,13 @@ Partial Public Module UserCode
         FileSys.WriteAllText(Path2, p1 & html & p2, False, System.Text.Encoding.UTF8)
         friendWeb.Address = path1
         Dim fontPicker1 As Foxtable.WinForm.FontPicker
-        fontPicker1 = CType(e.Form.Controls("FontPicker1"), Foxtable.WinForm.FontPicker)
+        fontPicker1 = e.Form.Controls("FontPicker1")
         ' The picker is set to match the font just written.
         fontPicker1.Value = "微软雅黑"
     End Sub
     Sub AwpaUDK0yoY757faj(ByVal e As Foxtable.FormEventArgs)
         Dim sc As Foxtable.WinForm.Button
-        sc = CType(e.Form.Controls("填数据"), Foxtable.WinForm.Button)
+        sc = e.Form.Controls("填数据")
         ' Clicking 填数据 on load fills the contract data as soon as the form opens.
         sc.PerformClick()
     End Sub
@@ -62,7 +62,7 @@ Partial Public Module UserCode
     ''' </summary>
     Sub A2xLbaqDMihJ40pFd(ByVal e As Foxtable.ControlEventArgs)
         Dim friendWeb As Foxtable.WinForm.WebBrowser
-        friendWeb = CType(e.Form.Controls("WebBrowser1"), Foxtable.WinForm.WebBrowser)
+        friendWeb = e.Form.Controls("WebBrowser1")
 
         Dim Path1 As String '获取word存放的路径
         Dim path2 As String '获取linshi文件存放路径

@@ -5,14 +5,14 @@ Imports Foxtable.Design
 Partial Public Module UserCode
     Sub A11mdfqAjwi9hGEOb(ByVal e As Foxtable.FormEventArgs)
         Dim tree As Foxtable.WinForm.TreeView
-        tree = CType(Forms("基础设置").Controls("fwTree"), Foxtable.WinForm.TreeView)
+        tree = Forms("基础设置").Controls("fwTree")
         Dim lv As Foxtable.WinForm.ListView
-        lv = CType(Forms("基础设置").Controls("fwLvw"), Foxtable.WinForm.ListView)
+        lv = Forms("基础设置").Controls("fwLvw")
         Dim louCB As Foxtable.WinForm.TextBox, fangCB As Foxtable.WinForm.TextBox
-        louCB = CType(e.Form.Controls("lfName"), Foxtable.WinForm.TextBox)
-        fangCB = CType(e.Form.Controls("lcName"), Foxtable.WinForm.TextBox)
+        louCB = e.Form.Controls("lfName")
+        fangCB = e.Form.Controls("lcName")
         Dim btn_sx As Foxtable.WinForm.Button
-        btn_sx = CType(Forms("基础设置").Controls("btn_sx"), Foxtable.WinForm.Button)
+        btn_sx = Forms("基础设置").Controls("btn_sx")
         Dim table As Foxtable.Table
         table = Tables("fangwuTable")
         ' The button text on 基础设置 decides whether this form adds or edits a room.
@@ -53,9 +53,9 @@ Partial Public Module UserCode
             ' At level 1 the selected node is the building. At level 2 the building is its parent.
             Select Case tree.SelectedNode.Level
                 Case 1
-                    louCB.Value = CType(tree.SelectedNode, Foxtable.CustomTreeNodeProperty).Text
+                    louCB.Value = tree.SelectedNode.Text
                 Case 2
-                    louCB.Value = CType(tree.SelectedNode.ParentNode, Foxtable.CustomTreeNodeProperty).Text
+                    louCB.Value = tree.SelectedNode.ParentNode.Text
             End Select
             fangCB.Value = lv.Current.Group
         End If

@@ -13,7 +13,7 @@ Public Module UserCode
         ' Column names must be month numbers 1 to 12 and the year combo must hold a year, or the
         ' DateTime constructors throw.
         If e.Col.IsNumeric And IsNumeric(e.Col.Name) Then
-            Dim comb As Foxtable.WinForm.ComboBox = CType(e.Form.Controls("Comb_选年份"), Foxtable.WinForm.ComboBox)
+            Dim comb As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_选年份")
             Dim List As New List(Of Foxtable.DataRow)
             Dim ym2 As DateTime = New DateTime(CInt(comb.SelectedValue), CInt(e.Col.Name), 1)
             ' The last day comes from DaysInMonth, so column "2" spans the 1st to the 28th or

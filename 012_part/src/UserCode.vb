@@ -74,7 +74,7 @@ Public Module UserCode
 
             Case "senior"
                 If e.Row("senior") = "设置" Then
-                    Dim tabCtl As Foxtable.WinForm.TabControl = CType(Forms("基础设置").Controls("Tab_FreeSR"), WinForm.TabControl)
+                    Dim tabCtl As Foxtable.WinForm.TabControl = Forms("基础设置").Controls("Tab_FreeSR")
                     tabCtl.Visible = True
                     Dim ft As Object = e.Table.Current("freeType")
                     If ft = "限额计费" Then
@@ -85,8 +85,8 @@ Public Module UserCode
                         ' Shows the part after "/" in the unit, so the unit must contain a "/".
                         Forms("基础设置").Controls("限额单位").Text = dw.Split("/"c)(1)
 
-                        Dim ff As Foxtable.WinForm.TextBox = CType(Forms("基础设置").Controls("Txt_Less"), WinForm.TextBox)
-                        Dim fg As Foxtable.WinForm.TextBox = CType(Forms("基础设置").Controls("Txt_limit"), WinForm.TextBox)
+                        Dim ff As Foxtable.WinForm.TextBox = Forms("基础设置").Controls("Txt_Less")
+                        Dim fg As Foxtable.WinForm.TextBox = Forms("基础设置").Controls("Txt_limit")
                         Dim fm As String = e.Row("Formula")
                         ' For limit pricing, Formula is stored as "less|limit". Without a "|" both
                         ' boxes are cleared.

@@ -1,10 +1,9 @@
 ' Stand-in for the Foxtable host: tree, icon list, context menus, topic bar, chart and drop-down box
 ' controls on real System.Windows.Forms controls.
 
-Namespace Foxtable
+Namespace Foxtable.WinForm
 
-    ''' <summary>The name and text of a tree node, as code reads them through a cast.</summary>
-    Public Class CustomTreeNodeProperty
+    Public Class TreeNode
         Friend ReadOnly Node As SWF.TreeNode
         Friend Sub New(node As SWF.TreeNode)
             Me.Node = node
@@ -23,23 +22,12 @@ Namespace Foxtable
             End Set
         End Property
         Public Overrides Function Equals(obj As Object) As Boolean
-            Dim o = TryCast(obj, CustomTreeNodeProperty)
+            Dim o = TryCast(obj, TreeNode)
             Return o IsNot Nothing AndAlso o.Node Is Node
         End Function
         Public Overrides Function GetHashCode() As Integer
             Return Node.GetHashCode()
         End Function
-    End Class
-
-End Namespace
-
-Namespace Foxtable.WinForm
-
-    Public Class TreeNode
-        Inherits CustomTreeNodeProperty
-        Friend Sub New(node As SWF.TreeNode)
-            MyBase.New(node)
-        End Sub
         Friend Shared Function [Of](n As SWF.TreeNode) As TreeNode
             Return If(n Is Nothing, Nothing, New TreeNode(n))
         End Function
