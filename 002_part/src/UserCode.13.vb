@@ -304,7 +304,7 @@ Partial Public Module UserCode
                 ' [PageNo] and [PageCount] are filled in per page when printing.
                 .PageFooter = "第[PageNo]页,共[PageCount]页"
                 .PageFooterLine = True
-                .PaperKind = 9
+                .PaperKind = Printing.PaperKind.A4
                 .FitIntoPage = True
                 .RightMargin = 8
                 .LeftMargin = 8

@@ -48,7 +48,7 @@ Public Module UserCode
             .SubTitle = " 客户信息统计情况--" & cb状态.Value & "              打印日期 : " & Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
             .PageFooter = "第[PageNo]页,共[PageCount]页"
             .PageFooterLine = True
-            .PaperKind = 9 'PaperKind.A4   
+            .PaperKind = Printing.PaperKind.A4
             .FitIntoPage = True
             .RightMargin = 8
             .LeftMargin = 8
@@ -73,7 +73,7 @@ Public Module UserCode
                 .SubTitle = dt开始.Value & "至" & dt结束.Value & " 收费按房间统计报表" & "              打印日期 : " & Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
                 .PageFooter = "第[PageNo]页,共[PageCount]页"
                 .PageFooterLine = True
-                .PaperKind = 9 'PaperKind.A4   
+                .PaperKind = Printing.PaperKind.A4
                 .FitIntoPage = True
                 .RightMargin = 8
                 .LeftMargin = 8
@@ -151,7 +151,7 @@ Public Module UserCode
                 .SubTitle = cb年份.Value & "年" & " 收费按年汇总统计报表" & "              打印日期 : " & Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
                 .PageFooter = "第[PageNo]页,共[PageCount]页"
                 .PageFooterLine = True
-                .PaperKind = 9 'PaperKind.A4   
+                .PaperKind = Printing.PaperKind.A4
                 .FitIntoPage = True
                 .RightMargin = 8
                 .LeftMargin = 8

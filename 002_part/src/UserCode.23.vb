@@ -314,7 +314,7 @@ Partial Public Module UserCode
             .PageFooter = "第[PageNo]页,共[PageCount]页"
             .PageFooterLine = True
             '设置打印纸张大小类型
-            .PaperKind = 9
+            .PaperKind = Printing.PaperKind.A4
             '设置打印区域大小
             .FitIntoPage = True
             '设置打左右边距
