@@ -45,8 +45,8 @@ Partial Module UserCode
         Dim Table_feiyong As Table = Tables("Waterfee")
         Dim Table_mingxi As Table = Tables("ChargeDetails")
         Dim Table_fangwu As Table = Tables("fangwuTable")
-        Dim Table_wuyeshoufei As Table = Tables("RentManagement")
-        Dim Table_zujin As Table = Tables("customerInfo")
+        Dim Table_rentManagement As Table = Tables("RentManagement")
+        Dim Table_customer As Table = Tables("customerInfo")
         Dim Drs_shoufei As New List(Of DataRow)
         Dim Drs_mingxi As New List(Of DataRow)
         Dim dr_house As DataRow
@@ -104,9 +104,9 @@ Partial Module UserCode
             row_add("收款方式") = dr("payment")
             ' The payer is reached through rentID, then customerID. If either lookup fails, 付款人
             ' stays blank.
-            dr_house = Table_wuyeshoufei.DataTable.Find("ID = " & dr("rentID"))
+            dr_house = Table_rentManagement.DataTable.Find("ID = " & dr("rentID"))
             If dr_house IsNot Nothing Then
-                dr_house = Table_zujin.DataTable.Find("ID = " & dr_house("customerID"))
+                dr_house = Table_customer.DataTable.Find("ID = " & dr_house("customerID"))
                 If dr_house IsNot Nothing Then
                     row_add("付款人") = dr_house("customerName")
                 End If

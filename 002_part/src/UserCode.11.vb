@@ -283,26 +283,26 @@ Partial Public Module UserCode
         t.StopRedraw()
         ' All rows are removed before the refill, so each query replaces the previous result.
         t.DataTable.DeleteFor("")
-        Dim aa As String
-        Dim fangjianName As Foxtable.DataRow
+        Dim totalOn As String
+        Dim foundRow As Foxtable.DataRow
         For Each row_zzb As Foxtable.DataRow In List_waterfee
             Dim newrow As Row = t.AddNew()
             newrow("收费日期") =  row_zzb("payDate")
             newrow("流水号") =  row_zzb("Serial")
             ' Building and room names are only filled when the room ID is found.
-            fangjianName = t_house.DataTable.Find("ID = " & row_zzb("roomID"))
-            If fangjianName Is Nothing = True Then
+            foundRow = t_house.DataTable.Find("ID = " & row_zzb("roomID"))
+            If foundRow Is Nothing = True Then
             Else
                 newrow("楼房名称") = t_house.DataTable.Find("ID = " & row_zzb("louID"))("fwName")
-                newrow("房间名称") = fangjianName("fwName")
+                newrow("房间名称") = foundRow("fwName")
             End If
             newrow("收款方式") = row_zzb("payment")
             '由租务流水号找到客户
-            fangjianName = t_rentManagement.DataTable.Find("ID = " & row_zzb("rentID"))
-            If fangjianName Is Nothing = False Then
-                fangjianName = t_customer.DataTable.Find("ID = " & fangjianName("customerID"))
-                If fangjianName Is Nothing = False Then
-                    newrow("付款人") = fangjianName("customerName")
+            foundRow = t_rentManagement.DataTable.Find("ID = " & row_zzb("rentID"))
+            If foundRow Is Nothing = False Then
+                foundRow = t_customer.DataTable.Find("ID = " & foundRow("customerID"))
+                If foundRow Is Nothing = False Then
+                    newrow("付款人") = foundRow("customerName")
                 End If
             End If
             newrow("操作类型") = row_zzb("opType")
@@ -318,7 +318,7 @@ Partial Public Module UserCode
                             he += row_CostDetail("xiaoji")
                             ' Names are appended for every row, so the list repeats. It becomes
                             ' the set of columns that the subtotals sum.
-                            aa = aa & col.Name & ","
+                            totalOn = totalOn & col.Name & ","
                         End If
                     Next
                     If newrow(col.Name) = 0 Then
@@ -329,33 +329,32 @@ Partial Public Module UserCode
             newrow("合计") = he
         Next
         ' 合计 is added last so it is also summed. With no rows, the list is just "合计".
-        aa = aa & "合计"
+        totalOn = totalOn & "合计"
         t.ResumeRedraw()
         '汇总设置
-        Dim bb As Table = Tables("财务中心_Table_房间流水")
-        bb.SubtotalGroups.Clear()
-        bb.ClearSubtotal()
+        t.SubtotalGroups.Clear()
+        t.ClearSubtotal()
         ' The checkbox decides whether subtotal rows are placed above or below their data.
-        bb.GroupAboveData = e.Form.Controls("IsAbove_房间流水").Checked
-        bb.TreeVisible = True
-        bb.SpillNode = True
+        t.GroupAboveData = e.Form.Controls("IsAbove_房间流水").Checked
+        t.TreeVisible = True
+        t.SpillNode = True
         Dim group As New Foxtable.SubtotalGroup()
         group.Aggregate = Foxtable.AggregateEnum.Sum
         group.GroupOn = "收费日期"
-        group.TotalOn = aa
+        group.TotalOn = totalOn
         ' {0} takes the value of the group on 收费日期.
         group.Caption = "{0}月 小计"
-        bb.SubtotalGroups.Add(group)
+        t.SubtotalGroups.Add(group)
 
         Dim group2 As New Foxtable.SubtotalGroup()
         group2.Aggregate = Foxtable.AggregateEnum.Sum
         ' "*" puts all rows in a single group, which produces the grand total.
         group2.GroupOn = "*"
-        group2.TotalOn = aa
+        group2.TotalOn = totalOn
         group2.Caption = "总计"
-        bb.SubtotalGroups.Add(group2)
+        t.SubtotalGroups.Add(group2)
 
-        bb.Subtotal(False)
+        t.Subtotal(False)
     End Sub
 
     '设备保存

@@ -185,9 +185,7 @@ Partial Public Module UserCode
                 sbTable.Filter = "roomID = " & fwTable.Current("ID")
             End If
 
-            Dim picSet As Foxtable.WinForm.PictureViewer
-            Dim sbPt As Foxtable.WinForm.PictureViewer = e.Form.Controls("PicShebei")
-            picSet = sbPt
+            Dim picSet As Foxtable.WinForm.PictureViewer = e.Form.Controls("PicShebei")
             picSet.AddCommand.Visible = True
             picSet.DeleteCommand.Visible = True
 

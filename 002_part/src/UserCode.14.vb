@@ -3,19 +3,19 @@ Imports Foxtable
 
 Partial Public Module UserCode
     Public Sub AtyDUBk4qdZLyrRTI(ByVal e As Foxtable.ControlEventArgs) '绑定到:[Form].[新增楼房].[命令按钮].[OK].[单击]
-        Dim roomName As WinForm.TextBox = e.Form.Controls("Txt_lfName")
+        Dim lfName As WinForm.TextBox = e.Form.Controls("Txt_lfName")
         Dim fjNum As WinForm.NumericComboBox = e.Form.Controls("Num_fjNum")
         Dim lcNum As WinForm.NumericComboBox = e.Form.Controls("Num_lcNum")
         Dim tab As WinForm.TabControl = e.Form.Controls("TabControl")
         Dim fwTable As Table = Tables("fangwuTable")
         Dim costTable As Table = Tables("CostSetting")
-        If roomName.Value Is Nothing Then
+        If lfName.Value Is Nothing Then
             MessageBox.Show("楼房名称不可以为空!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
         ' Single quotes in the name are doubled so that a name containing an apostrophe cannot
         ' break the filter expression.
-        If fwTable.DataTable.Find("[fwName] = '" & CStr(roomName.Value).Replace("'", "''") & " '") IsNot Nothing Then
+        If fwTable.DataTable.Find("[fwName] = '" & CStr(lfName.Value).Replace("'", "''") & " '") IsNot Nothing Then
             MessageBox.Show("已经存在相同名称的楼房,请使用其它名称!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
@@ -74,7 +74,7 @@ Partial Public Module UserCode
         fwRowLou("ID") = fwRowLou("_identify")
         fwRowLou("fuID") = 0
         fwRowLou("louID") = 0
-        fwRowLou("fwName") = roomName.Value
+        fwRowLou("fwName") = lfName.Value
         fwRowLou("levelType") = "楼房"
 
         '添加10个押金租金,合同日期都属于楼房的  先添加
@@ -123,12 +123,12 @@ Partial Public Module UserCode
         ' tracked here.
         pgBar.Maximum = fangJianList.Count
 
-        For Each aa As Row In fangJianList
+        For Each roomRow As Row In fangJianList
             pgBar.Value = pgBar.Value + 1 '进度条模块
             For j As Integer = 1 To cstNum
                 Dim cstRow As Row = costTable.AddNew()
                 cstRow("lfID") = fwRowLou("ID")
-                cstRow("roomID") = aa("ID")
+                cstRow("roomID") = roomRow("ID")
                 cstRow("senID") = j
                 cstRow("sortID") = j
                 cstRow("ID") = cstRow("_identify")
@@ -143,14 +143,14 @@ Partial Public Module UserCode
         costTable.DataTable.Save()
 
         ' The new building name is handed over through the button's Text before the click.
-        Dim txt As WinForm.Button = Forms("基础设置").Controls("btn_tree")
-        txt.Text = roomName.Value
-        txt.PerformClick()
+        Dim btn_tree As WinForm.Button = Forms("基础设置").Controls("btn_tree")
+        btn_tree.Text = lfName.Value
+        btn_tree.PerformClick()
 
         ' Selecting the new building there is skipped when that form is closed.
         If Forms("日常管理").Opened Then
             Dim louCom As WinForm.ComboBox = Forms("日常管理").Controls("fwLouFang")
-            louCom.SelectedValue = roomName.Value
+            louCom.SelectedValue = lfName.Value
         End If
         MessageBox.Show("添加楼房成功!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         e.Form.Close()
@@ -373,25 +373,25 @@ Partial Public Module UserCode
         Dim fwTable As DataTable = DataTables("fangwuTable")
         '遍历项目的时候就做计算
         For i As Integer = 0 To xiangmu.ToArray.Length - 1 '循环添加数据
-            Dim aa As Row = infoTable.AddNew()
-            aa("提醒项目") = xiangmu(i)
+            Dim infoRow As Row = infoTable.AddNew()
+            infoRow("提醒项目") = xiangmu(i)
             Select Case xiangmu(i)
                 Case "欠费房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and chargeState = 1") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and chargeState = 1") & " 间"
                 Case "待进账房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and IsHouston = 1") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and IsHouston = 1") & " 间"
                 Case "标记房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and flagState = 1") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and flagState = 1") & " 间"
                 Case "已租房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and rentalState = 1") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and rentalState = 1") & " 间"
                 Case "未租房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and rentalState = 0 and levelType = '房间'") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and rentalState = 0 and levelType = '房间'") & " 间"
                 Case "全部房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and levelType = '房间'") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and levelType = '房间'") & " 间"
                 Case "合同到期房屋"
-                    aa("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and [contractStatus] = 1") & " 间"
+                    infoRow("统计") = fwTable.Compute("Count([fwName])", "usingState = 1 and [contractStatus] = 1") & " 间"
                 Case "房屋总面积"
-                    aa("统计") = fwTable.Compute("Sum(fwArea)", "[usingState] = 1 and levelType = '房间' ") & " ㎡"
+                    infoRow("统计") = fwTable.Compute("Sum(fwArea)", "[usingState] = 1 and levelType = '房间' ") & " ㎡"
             End Select
 
         Next

@@ -165,10 +165,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AgdBJmz0Uv8EKR09J(ByVal e As Foxtable.FormEventArgs)
-        Dim ComboBox1 As Foxtable.WinForm.ComboBox = e.Form.Controls("fwLouFang")
-        If ComboBox1.Items.Count > 0 Then
+        Dim fwLouFang As Foxtable.WinForm.ComboBox = e.Form.Controls("fwLouFang")
+        If fwLouFang.Items.Count > 0 Then
             ' The first building is picked only when the list has any.
-            ComboBox1.SelectedIndex = 0
+            fwLouFang.SelectedIndex = 0
         End If
 
         ' Each time the form loads, every row of the room status table is cleared.

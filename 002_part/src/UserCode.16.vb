@@ -95,10 +95,9 @@ Partial Public Module UserCode
                 Exit Sub
             End If
             If e.Form.Text = "换表" Then
-                Dim dtimeNow As Foxtable.WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
                 ' The new meter's date must be strictly later than the date of the selected
                 ' reading. The same date is refused.
-                If dtimeNow.Value <= drChaobiao.Item("riqi") Then
+                If dtpickerTime.Value <= drChaobiao.Item("riqi") Then
                     MessageBox.Show("换表时:新表的录入日期必须大于旧表的日期")
                     Exit Sub
 
@@ -282,11 +281,11 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub ShangTitleLabel_Formatting(ByVal e As Foxtable.FormattingEventArgs)
-        Dim dtRoom As Foxtable.Table = Tables("Waterfee")
+        Dim dtWaterfee As Foxtable.Table = Tables("Waterfee")
 
         ' Uses the first Waterfee row of the current room. With no row, the label text is left
         ' unchanged.
-        Dim dr As Foxtable.DataRow = dtRoom.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID"), "", 0)
+        Dim dr As Foxtable.DataRow = dtWaterfee.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID"), "", 0)
         If dr Is Nothing Then
             Return
         End If
@@ -299,10 +298,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub ShuiNoLabel_Formatting(ByVal e As Foxtable.FormattingEventArgs)
-        Dim dtRoom As Foxtable.Table = Tables("Waterfee")
+        Dim dtWaterfee As Foxtable.Table = Tables("Waterfee")
 
         ' Same lookup as the title label: the first Waterfee row of the current room.
-        Dim dr As Foxtable.DataRow = dtRoom.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID"), "", 0)
+        Dim dr As Foxtable.DataRow = dtWaterfee.DataTable.Find("roomID = " & Tables("fangwuTable").Current("ID"), "", 0)
         If dr Is Nothing Then
             Return
         End If

@@ -31,23 +31,22 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub ComboBox1_LocationChanged(ByVal e As ControlEventArgs)
-        Dim Combo1 As WinForm.NumericComboBox = e.Form.Controls("Num_lcNum")
         Dim taber As WinForm.TabControl = e.Form.Controls("TabControl")
         Dim btnAdd As WinForm.Button = e.Form.Controls("btnAdd")
         Dim btnReturn As WinForm.Button = e.Form.Controls("btnReturn")
         Dim ProgressBar1 As WinForm.ProgressBar = e.Form.Controls("ProgressBar1")
-        Dim chanColor = e.Sender.SelectedPage.Text
+        Dim pageText = e.Sender.SelectedPage.Text
 
         ' Pages are matched by their text, so renaming a page stops the resize. The second layout
         ' is 120 taller, and the tab, bar and buttons shift down by about the same amount.
-        If chanColor = "每层房间数相同" Then
+        If pageText = "每层房间数相同" Then
             taber.SelectedIndex = 0
             e.Form.BaseForm.Height = 336
             taber.Height = 138
             ProgressBar1.Top = 243
             btnAdd.Top = 270
             btnReturn.Top = 270
-        ElseIf chanColor = "每层房间数不同" Then
+        ElseIf pageText = "每层房间数不同" Then
             taber.SelectedIndex = 1
             e.Form.BaseForm.Height = 456
             taber.Height = 260
@@ -114,13 +113,13 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub btnRegImport_Click(ByVal e As ControlEventArgs)
-        Dim Comb_Year As WinForm.ComboBox = e.Form.Controls("Comb_bylf")
-        Dim Comb_Year2 As WinForm.ComboBox = e.Form.Controls("Comb_bynf")
-        Dim Comb_Mon As WinForm.ComboBox = e.Form.Controls("Comb_byyf")
+        Dim Comb_bylf As WinForm.ComboBox = e.Form.Controls("Comb_bylf")
+        Dim Comb_bynf As WinForm.ComboBox = e.Form.Controls("Comb_bynf")
+        Dim Comb_byyf As WinForm.ComboBox = e.Form.Controls("Comb_byyf")
 
 
         ' Only the building is checked. Year and month enter the subtitle as selected.
-        If Comb_Year.Value = "请选择楼房" Then
+        If Comb_bylf.Value = "请选择楼房" Then
             MessageBox.Show("请选择您要打印表格的楼房!", "提示")
             Exit Sub
         End If
@@ -129,8 +128,8 @@ Partial Public Module UserCode
         Dim pdt As DataTable = DataTables("parameter")
         With Tables("财务中心_Table_本月情况").PrintInfo
             ' Needs a parameter row with paraCode 'Heading'.
-            .Title = pdt.Find("paraCode = 'Heading'")("paraValue") & " 【" & Comb_Year.Value & "】"
-            .SubTitle = Comb_Year2.Value & "年" & Comb_Mon.Value & "月" & " 收费按月明细统计报表" & "              打印日期 : " & Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
+            .Title = pdt.Find("paraCode = 'Heading'")("paraValue") & " 【" & Comb_bylf.Value & "】"
+            .SubTitle = Comb_bynf.Value & "年" & Comb_byyf.Value & "月" & " 收费按月明细统计报表" & "              打印日期 : " & Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
             .PageFooter = "第[PageNo]页,共[PageCount]页"
             .PageFooterLine = True '表示打印页脚线
             .PaperKind = PaperKind.A4

@@ -5,14 +5,14 @@ Partial Public Module UserCode
 
     Public Sub APqo4cxWPBFqSWMPm(ByVal e As Foxtable.ControlEventArgs)
         Dim dt As Foxtable.DataTable = DataTables("fangwuTable")
-        Dim selectedFloorDr As Foxtable.DataRow
+        Dim buildingDr As Foxtable.DataRow
         Dim RoomStr As String
-        Dim Roomrows As New List(Of Foxtable.DataRow)
+        Dim floorRows As New List(Of Foxtable.DataRow)
         Dim rows As New List(Of Foxtable.DataRow)
         Dim drs As New List(Of Foxtable.DataRow)
         Dim lvw As Foxtable.WinForm.ListView = e.Form.Controls("fwLvw")
-        Dim floorCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("fwLouFang")
-        Dim layerCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("fwLouCeng")
+        Dim buildingCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("fwLouFang")
+        Dim floorCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("fwLouCeng")
         Dim filterCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("fwFilter")
         Dim lvwItem As Foxtable.WinForm.ListViewRow
         Dim lvwGroup As Foxtable.WinForm.ListViewGroup
@@ -23,64 +23,64 @@ Partial Public Module UserCode
         lvw.StopRedraw()  '停止重绘
         lvw.Groups.Clear()
         lvw.Rows.Clear()
-        selectedFloorDr = floorCombo.SelectedItem
-        If layerCombo.Value = "全部" Then
-            ' Room rows link to their parent by fuID. This picks the layer rows under the selected
-            ' building, and each layer's ID then selects its rooms below.
-            Roomrows = dt.Select("[fuID] = " & selectedFloorDr.Item("ID") & " and [usingState] = 1", "ID")
+        buildingDr = buildingCombo.SelectedItem
+        If floorCombo.Value = "全部" Then
+            ' Room rows link to their parent by fuID. This picks the floor rows under the selected
+            ' building, and each floor's ID then selects its rooms below.
+            floorRows = dt.Select("[fuID] = " & buildingDr.Item("ID") & " and [usingState] = 1", "ID")
         Else
-            ' Single quotes in the layer name are doubled so the name stays one string literal in
+            ' Single quotes in the floor name are doubled so the name stays one string literal in
             ' the filter.
-            Roomrows = dt.Select("[fuID] = " & selectedFloorDr.Item("ID") & "and [fwName] = '" & Replace(layerCombo.Value & "", "'", "''") & "'" & " And [usingState] = 1", "ID")
+            floorRows = dt.Select("[fuID] = " & buildingDr.Item("ID") & "and [fwName] = '" & Replace(floorCombo.Value & "", "'", "''") & "'" & " And [usingState] = 1", "ID")
         End If
         ' The first pass only creates the groups, so that items added in the second pass can join
         ' a group by its name.
-        For Each rowRoom In Roomrows
+        For Each floorRow In floorRows
             fwTypeValue = filterCombo.Value
             ' This Select Case must match the one in the second pass, or the group count will
             ' differ from the rooms listed.
             Select Case fwTypeValue
 
                 Case "全部"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1"
                 Case "欠费"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [rentalState] = 1 and [chargeState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [rentalState] = 1 and [chargeState] = 1"
                 Case "已租"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [rentalState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [rentalState] = 1"
                 Case "未租"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [rentalState] = 0"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [rentalState] = 0"
                 Case "已到期"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [contractStatus] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [contractStatus] = 1"
                 Case "待进账"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [IsHouston] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [IsHouston] = 1"
                 Case "已标记"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [flagState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [flagState] = 1"
             End Select
             rows = dt.Select(RoomStr, "ID")
             lvwGroup = lvw.Groups.Add
-            lvwGroup.Name = rowRoom.Item("fwname")
-            ' The count uses the same filter as the room items, so a layer with no matching rooms
+            lvwGroup.Name = floorRow.Item("fwname")
+            ' The count uses the same filter as the room items, so a floor with no matching rooms
             ' still shows a group with 0.
-            lvwGroup.Text = rowRoom.Item("fwname") & "  ( " & rows.Count & "间  )  "
+            lvwGroup.Text = floorRow.Item("fwname") & "  ( " & rows.Count & "间  )  "
         Next
 
-        For Each rowRoom In Roomrows
+        For Each floorRow In floorRows
             fwTypeValue = filterCombo.Value
             Select Case fwTypeValue
                 Case "全部"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1"
                 Case "欠费"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [rentalState] = 1 and [chargeState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [rentalState] = 1 and [chargeState] = 1"
                 Case "已租"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [rentalState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [rentalState] = 1"
                 Case "未租"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [rentalState] = 0"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [rentalState] = 0"
                 Case "已到期"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [contractStatus] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [contractStatus] = 1"
                 Case "待进账"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [IsHouston] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [IsHouston] = 1"
                 Case "已标记"
-                    RoomStr = "[fuID] = " & rowRoom.Item("ID") & "and [usingState] = 1 and [flagState] = 1"
+                    RoomStr = "[fuID] = " & floorRow.Item("ID") & "and [usingState] = 1 and [flagState] = 1"
             End Select
             rows = dt.Select(RoomStr, "ID")
             For Each rowFW In rows
@@ -139,7 +139,7 @@ Partial Public Module UserCode
                 lvwItem.ImageKey = dictm
                 lvwItem.Name = rowFW.Item("ID")
                 lvwItem.Text = rowFW.Item("fwName")
-                lvwItem.Group = rowRoom.Item("fwName")
+                lvwItem.Group = floorRow.Item("fwName")
                 ' The DataRow is kept in Tag so later handlers can reach the room without another
                 ' lookup.
                 lvwItem.Tag = rowFW

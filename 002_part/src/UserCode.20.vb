@@ -137,31 +137,29 @@ Partial Public Module UserCode
             .Build(True)
         End With
 
-        Dim table11 As Foxtable.Table = Tables("Waterfee")
-        Dim table12 As Foxtable.Table = Tables("财务中心_Table_统计图")
+        Dim waterfeeTable As Foxtable.Table = Tables("Waterfee")
+        Dim chartTable As Foxtable.Table = Tables("财务中心_Table_统计图")
 
         '设置统计图的数据源
-        table12.DataSource = builder.BuildDataSource()
+        chartTable.DataSource = builder.BuildDataSource()
 
         Dim row As Foxtable.Row
         ' There is one row per month of the current year, each covering day 1 through the month's
         ' last day.
         For i As Integer = 1 To 12
-            row = table12.AddNew()
+            row = chartTable.AddNew()
             row("日期") = CStr(i) & "月"
             Dim from As Date = New Date(Date.Today.Year, i, 1)
-            Dim end12 As Date = New Date(Date.Today.Year, i, Date.DaysInMonth(Date.Today.Year, i))
+            Dim monthEnd As Date = New Date(Date.Today.Year, i, Date.DaysInMonth(Date.Today.Year, i))
             ' Only rows with Houston = 1 are summed, which the chart header calls booked fees.
-            row("收入") = table11.DataTable.Compute("sum(paid)", "opType = '收费' and Houston = 1 and payDate >= #" & from & "# and payDate <= #" & end12 & "#")
+            row("收入") = waterfeeTable.DataTable.Compute("sum(paid)", "opType = '收费' and Houston = 1 and payDate >= #" & from & "# and payDate <= #" & monthEnd & "#")
             ' 支出 is the negated refund sum. A 收入 of 500 with a refund sum of -120 gives 支出 120 and
             ' 利润 380.
-            row("支出") = -table11.DataTable.Compute("sum(paid)", "opType = '退费' and Houston = 1 and payDate >= #" & from & "# and payDate <= #" & end12 & "#")
+            row("支出") = -waterfeeTable.DataTable.Compute("sum(paid)", "opType = '退费' and Houston = 1 and payDate >= #" & from & "# and payDate <= #" & monthEnd & "#")
             row("利润") = row("收入") - row("支出")
         Next
-        table12 = Nothing
 
         '设置图表的显示类型
-        Dim table2 As Foxtable.Table = Tables("财务中心_Table_统计图")
         Dim chart As Foxtable.WinForm.Chart = e.Form.Controls("Chart1")
         chart.ChartType = Foxtable.ChartTypeEnum.Bar
         ''设置图表的数据源为外部源，只针对窗口设置，网页版设置无效
@@ -172,7 +170,7 @@ Partial Public Module UserCode
 
         Dim item1 As Foxtable.WinForm.ChartSeries
         '循环所有列
-        For Each col1 As Foxtable.Col In table2.Cols
+        For Each col1 As Foxtable.Col In chartTable.Cols
             '不处理日期列
             If col1.Name <> "日期" Then
                 '添加系列
@@ -206,8 +204,8 @@ Partial Public Module UserCode
         Forms("财务中心").Open()
 
         ' This opens 财务中心 on its first tab.
-        Dim table As WinForm.TabControl = Forms("财务中心").Controls("TabControl1")
-        table.SelectedIndex = 0
+        Dim TabControl1 As WinForm.TabControl = Forms("财务中心").Controls("TabControl1")
+        TabControl1.SelectedIndex = 0
     End Sub
 
     '停用
@@ -329,27 +327,27 @@ Partial Public Module UserCode
         MainTable = Tables("Waterfee")
         Forms("财务中心").Open()
 
-        Dim table1 As WinForm.ComboBox = Forms("财务中心").Controls("Comb_byyf")
-        Dim table2 As WinForm.ComboBox = Forms("财务中心").Controls("Comb_bynf")
-        Dim table3 As WinForm.ComboBox = Forms("财务中心").Controls("Comb_bylf")
+        Dim Comb_byyf As WinForm.ComboBox = Forms("财务中心").Controls("Comb_byyf")
+        Dim Comb_bynf As WinForm.ComboBox = Forms("财务中心").Controls("Comb_bynf")
+        Dim Comb_bylf As WinForm.ComboBox = Forms("财务中心").Controls("Comb_bylf")
         Dim m As Integer = 1
-        Dim hhh As String
+        Dim monthList As String
         Dim k As Integer
         ' This builds two-digit months up to the current month, for example 01|02|03 in March.
         ' The value below uses the same format so it matches a list entry.
         For k = m To Date.Today.Month
-            hhh = hhh & "|" & Format(k, "00")
+            monthList = monthList & "|" & Format(k, "00")
         Next k
-        table1.ComboList = hhh.Trim("|")
-        If table3.Items.Count > 0 Then
-            table3.SelectedIndex = 0
+        Comb_byyf.ComboList = monthList.Trim("|")
+        If Comb_bylf.Items.Count > 0 Then
+            Comb_bylf.SelectedIndex = 0
         End If
-        table2.Value = Date.Today.Year
-        table1.Value = Format(Date.Today.Month, "00")
+        Comb_bynf.Value = Date.Today.Year
+        Comb_byyf.Value = Format(Date.Today.Month, "00")
 
-        Dim table As WinForm.TabControl = Forms("财务中心").Controls("TabControl1")
+        Dim TabControl1 As WinForm.TabControl = Forms("财务中心").Controls("TabControl1")
         ' This opens 财务中心 on its third tab.
-        table.SelectedIndex = 2
+        TabControl1.SelectedIndex = 2
     End Sub
 
     Public Sub AzJnXv6DxM1XYjKaU(ByVal e As Foxtable.ControlEventArgs)
@@ -372,12 +370,12 @@ Partial Public Module UserCode
     '按费用汇总收入比例
     Public Sub Awzv6rHJbwjwLBByv(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim GroupTableBuilder11 As New GroupTableBuilder("统计", DataTables("ChargeDetails"))  '合计
+        Dim builder As New GroupTableBuilder("统计", DataTables("ChargeDetails"))  '合计
         ' The filter covers the whole current calendar year, paid rows only.
-        GroupTableBuilder11.Filter = "addDate >= #" & New Date(Date.Today.Year, 1, 1) & "# and addDate <= #" & New Date(Date.Today.Year, 12, Date.DaysInMonth(Date.Today.Year, 12)) & "# and Houston = 1"
-        GroupTableBuilder11.Groups.AddDef("freeName", "费用名称")
-        GroupTableBuilder11.Totals.AddDef("xiaoji", False)
-        GroupTableBuilder11.Build()
+        builder.Filter = "addDate >= #" & New Date(Date.Today.Year, 1, 1) & "# and addDate <= #" & New Date(Date.Today.Year, 12, Date.DaysInMonth(Date.Today.Year, 12)) & "# and Houston = 1"
+        builder.Groups.AddDef("freeName", "费用名称")
+        builder.Totals.AddDef("xiaoji", False)
+        builder.Build()
 
         Dim table As Foxtable.Table = Tables("统计")
         ' heji is the year's total used for each slice's share.

@@ -61,13 +61,13 @@ Partial Public Module UserCode
 
     Public Sub AsVgLn0kgJOff1k3L(ByVal e As Foxtable.ControlEventArgs)
         '查询
-        Dim tpicker_year As ComboBox = e.Form.Controls("Comb_选年份")
-        Dim comb_lc As ComboBox = e.Form.Controls("Comb_选仪表")
+        Dim comb_year As ComboBox = e.Form.Controls("Comb_选年份")
+        Dim comb_yibiao As ComboBox = e.Form.Controls("Comb_选仪表")
         Dim comb_loud As ComboBox = e.Form.Controls("Comb_选楼房")
         Dim comb_show As ComboBox = e.Form.Controls("Comb_filter")
         Dim mDr As DataRow
         ' Building, meter and year must all be chosen, since each is used in the filters below.
-        If comb_loud.SelectedValue = "" Or comb_lc.SelectedValue = "" Or tpicker_year.SelectedValue = "" Then
+        If comb_loud.SelectedValue = "" Or comb_yibiao.SelectedValue = "" Or comb_year.SelectedValue = "" Then
             MessageBox.Show("请先选择楼房,仪表,和年份", "提示")
             Exit Sub
         End If
@@ -84,10 +84,10 @@ Partial Public Module UserCode
         '手动先清空表
         tb_free.DataTable.DeleteFor("")
         Dim t1, t2, Time2 As DateTime
-        t1 = New DateTime(CInt(tpicker_year.SelectedValue), 1, 1)
+        t1 = New DateTime(CInt(comb_year.SelectedValue), 1, 1)
         ' Range is 1 January to 31 December of the chosen year, and both ends are inclusive in the
         ' filter below.
-        t2 = New DateTime(CInt(tpicker_year.SelectedValue), 12, DateTime.DaysInMonth(tpicker_year.SelectedValue, 12))
+        t2 = New DateTime(CInt(comb_year.SelectedValue), 12, DateTime.DaysInMonth(comb_year.SelectedValue, 12))
 
         Dim str As String = "[addDate] >= #" & t1 & "# And [addDate] <= #" & t2 & "#"
 
@@ -101,17 +101,17 @@ Partial Public Module UserCode
                     Dim R As Row = tb_free.AddNew
                     R("roomID") = dr.Item("ID")
                     mDr = DataTables("CostSetting").Find("roomID = " & dr.Item("ID") & " And freeName = '" & _
-                                                         comb_lc.SelectedValue & " '", "addDate")
+                                                         comb_yibiao.SelectedValue & " '", "addDate")
                     ' When no cost setting matches, the room still gets a row, with freeID left
                     ' empty.
                     If Not (mDr Is Nothing) Then
                         R("freeID") = mDr.Item("ID")
                     End If
                     R("fwName") = dr.Item("fwName")
-                    R("freeName") = comb_lc.SelectedValue
+                    R("freeName") = comb_yibiao.SelectedValue
 
                     allRow = DataTables("yibiao").Select("roomID = " & dr.Item("ID") & " And freeName = '" & _
-                                                         comb_lc.SelectedValue & " ' and " & str, "addDate")
+                                                         comb_yibiao.SelectedValue & " ' and " & str, "addDate")
                     '给表格一个循环的机会
                     For Each c As Col In tb_free.Cols
                         ' 看列名是数字的话(就是月份)
@@ -136,22 +136,22 @@ Partial Public Module UserCode
                     Dim R As Row = tb_free.AddNew
                     R("roomID") = dr.Item("ID")
                     mDr = DataTables("CostSetting").Find("roomID = " & dr.Item("ID") & " And freeName = '" & _
-                                                         comb_lc.SelectedValue & " '", "addDate")
+                                                         comb_yibiao.SelectedValue & " '", "addDate")
                     If Not (mDr Is Nothing) Then
                         R("freeID") = mDr.Item("ID")
                     End If
                     R("fwName") = dr.Item("fwName")
-                    R("freeName") = comb_lc.SelectedValue
+                    R("freeName") = comb_yibiao.SelectedValue
                     '给表格一个循环的机会
 
                     For Each c As Col In tb_free.Cols
                         ' 看列名是数字的话(就是月份)
                         If IsNumeric(c.Name) Then
                             '再在明细表里找到小于当月总数的最后一条记录
-                            t2 = New DateTime(CInt(tpicker_year.SelectedValue), CInt(c.Name), DateTime.DaysInMonth(tpicker_year.SelectedValue, CInt(c.Name)))
+                            t2 = New DateTime(CInt(comb_year.SelectedValue), CInt(c.Name), DateTime.DaysInMonth(comb_year.SelectedValue, CInt(c.Name)))
 
                             allRow = DataTables("yibiao").Select("roomID = " & dr.Item("ID") & " And freeName = '" & _
-                                                                 comb_lc.SelectedValue & " ' and [addDate] <=  #" & t2 & "#", "addDate DESC")
+                                                                 comb_yibiao.SelectedValue & " ' and [addDate] <=  #" & t2 & "#", "addDate DESC")
                             '这里判断，读数变化，读数增减
                             If allRow.Count > 1 Then
                                 Time2 = allRow(0).Item("addDate")
@@ -194,22 +194,22 @@ Partial Public Module UserCode
                     Dim R As Row = tb_free.AddNew
                     R("roomID") = dr.Item("ID")
                     mDr = DataTables("CostSetting").Find("roomID = " & dr.Item("ID") & " And freeName = '" & _
-                                                         comb_lc.SelectedValue & " '", "addDate")
+                                                         comb_yibiao.SelectedValue & " '", "addDate")
                     If Not (mDr Is Nothing) Then
                         R("freeID") = mDr.Item("ID")
                     End If
                     R("fwName") = dr.Item("fwName")
-                    R("freeName") = comb_lc.SelectedValue
+                    R("freeName") = comb_yibiao.SelectedValue
                     '给表格一个循环的机会
 
                     For Each c As Col In tb_free.Cols
                         ' 看列名是数字的话(就是月份)
                         If IsNumeric(c.Name) Then
                             '再在明细表里找到小于当月总数的最后一条记录
-                            t2 = New DateTime(CInt(tpicker_year.SelectedValue), CInt(c.Name), DateTime.DaysInMonth(tpicker_year.SelectedValue, CInt(c.Name)))
+                            t2 = New DateTime(CInt(comb_year.SelectedValue), CInt(c.Name), DateTime.DaysInMonth(comb_year.SelectedValue, CInt(c.Name)))
 
                             allRow = DataTables("yibiao").Select("roomID = " & dr.Item("ID") & " And freeName = '" & _
-                                                                 comb_lc.SelectedValue & " ' and [addDate] <=  #" & t2 & "#", "addDate DESC")
+                                                                 comb_yibiao.SelectedValue & " ' and [addDate] <=  #" & t2 & "#", "addDate DESC")
                             '这里判断，读数变化，读数增减
                             If allRow.Count > 1 Then
                                 Time2 = allRow(0).Item("addDate")

@@ -27,19 +27,19 @@ Partial Public Module UserCode
         Path2 = ProjectPath & "soure\doc.doc"
         Dim html As String
         html = FileSys.ReadAllText(path1)
-        Dim jj, kk As Integer
-        kk = html.IndexOf("ziti =")
-        jj = html.IndexOf("// =")
+        Dim fontEnd, fontStart As Integer
+        fontStart = html.IndexOf("ziti =")
+        fontEnd = html.IndexOf("// =")
         Dim p1, p2 As String
-        p1 = html.Substring(0, kk)
-        p2 = html.Substring(jj, html.Length - jj)
+        p1 = html.Substring(0, fontStart)
+        p2 = html.Substring(fontEnd, html.Length - fontEnd)
         ' The middle part runs from "ziti =" up to but not including "// =". p1 and p2 keep
         ' everything else unchanged.
-        html = html.Substring(kk, jj - kk)
-        Dim a1 As String = "微软雅黑"
+        html = html.Substring(fontStart, fontEnd - fontStart)
+        Dim fontName As String = "微软雅黑"
         ' Replacing the whole segment swaps it out entirely, so for example ziti = "宋体" becomes
         ' ziti = "微软雅黑".
-        html = html.Replace(html, "ziti = """ & a1 & """ ")
+        html = html.Replace(html, "ziti = """ & fontName & """ ")
 
         FileSys.WriteAllText(path1, p1 & html & p2, False, System.Text.Encoding.UTF8)
         ' doc.doc gets the same HTML text in UTF-8, so the opened or printed contract matches the
@@ -70,15 +70,15 @@ Partial Public Module UserCode
         Path2 = ProjectPath & "soure\doc.doc"
         Dim html As String
         html = FileSys.ReadAllText(path1)
-        Dim jj, kk As Integer
-        kk = html.IndexOf("ziti =")
-        jj = html.IndexOf("// =")
+        Dim fontEnd, fontStart As Integer
+        fontStart = html.IndexOf("ziti =")
+        fontEnd = html.IndexOf("// =")
         Dim p1, p2 As String
-        p1 = html.Substring(0, kk)
-        p2 = html.Substring(jj, html.Length - jj)
-        html = html.Substring(kk, jj - kk)
-        Dim a1 As String = e.Sender.Value
-        html = html.Replace(html, "ziti = """ & a1 & """ ")
+        p1 = html.Substring(0, fontStart)
+        p2 = html.Substring(fontEnd, html.Length - fontEnd)
+        html = html.Substring(fontStart, fontEnd - fontStart)
+        Dim fontName As String = e.Sender.Value
+        html = html.Replace(html, "ziti = """ & fontName & """ ")
 
         FileSys.WriteAllText(path1, p1 & html & p2, False, System.Text.Encoding.UTF8)
         FileSys.WriteAllText(Path2, p1 & html & p2, False, System.Text.Encoding.UTF8)
