@@ -124,7 +124,7 @@ Partial Module UserCode
                             row_add(col.Name) = dr_mingxi("xiaoji")
                             sum_total += dr_mingxi("xiaoji")
                             ' The list keeps one name for every matched detail, repeats included,
-                            ' and is used at 137 and 144 as the set of columns to total.
+                            ' and is used below as the set of columns the subtotals sum.
                             str_jihe &= col.Name & ","
                         End If
                     Next
